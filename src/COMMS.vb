@@ -72,8 +72,8 @@ Module comms
         ' Until a serial number arrives, the unit is sent "N" at most once per second.
         If frmMain.txtNumSerieDyno.Text = "" Then
             Static prox_pregunta As Single
-            If Timer > prox_pregunta Then
-                prox_pregunta = Timer + 1
+            If DateAndTime.Timer > prox_pregunta Then
+                prox_pregunta = DateAndTime.Timer + 1
                 Dim comando As String
                 comando = "N"
                 SP_PortOutput(comando, 1)

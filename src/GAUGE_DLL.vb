@@ -65,4 +65,9 @@ Module GAUGE_DLL
         GP_PEAK_Y
         GP_DO_NOT_MOVE
     End Enum
+    Enum DialProp
+        DP_RANGE = GaugeProp.GP_MAX_X
+        DP_STYLE = GaugeProp.GP_STYLE
+        DP_BORDER = GaugeProp.GP_SHOW_BOX
+    End Enum
 End Module

@@ -184,7 +184,7 @@ Module Report
         'imprimir cabecalho
         On Error Resume Next
         Dim w, h As Integer
-        Dim logo As Drawing.Image = Drawing.Image.FromFile(main_path & "\logo-print.png")
+        Dim logo As Drawing.Image = Drawing.Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(main_path & "\logo-print.png")))
         If Err.Number <> 0 Then
             MsgBox(config.msg(34) & Err.Description, MsgBoxStyle.Exclamation)
         End If

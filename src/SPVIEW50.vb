@@ -171,6 +171,7 @@ Module SPVIEW50
         ref_line
         draw_dot__
         peak
+        water
     End Enum
 
     Public Enum CT
@@ -364,6 +365,39 @@ Module SPVIEW50
 
     End Enum
 
+    ''' <summary>
+    ''' Channel keys of the recorded test, the CH keys where one is the other. All stay below
+    ''' MAX_CHANNELS.
+    ''' </summary>
+    Public Enum CD
+        accel = CH.ACCEL1
+        RPM = CH.ROLLER_M
+        power = CH.POWER
+        EST_RPM = CH.CALC_RPM
+        energy = 59
+        custom1 = 225
+        custom2 = 226
+        custom8 = 232
+        custom15 = 239
+    End Enum
+
+    ''' <summary>
+    ''' A channel key whose timeout shows whether samples arrive.
+    ''' </summary>
+    Public Const SP_CI_RawPos10 As Short = CH.ROLLER_M
+
+    ''' <summary>
+    ''' View options of SP_SetViewOpt, continuing the VO codes.
+    ''' </summary>
+    Public Enum CF
+        bkg_color = VO.BackColor
+        grid_color = VO.GridColor
+        skip_bp = VO.ShowPeakValues + 1
+        Md_bkg_color
+        Md_ch_amp
+        bkg_img
+    End Enum
+
     Public Enum EVENTS
         SD_START
         START_TEST
@@ -504,7 +538,23 @@ Module SPVIEW50
         WheelDiameter
         Xratio
         TestSize
+        pulse_dist
+        sampling_freq
+        PID_not_responding_times
+        count = pos_view
+        size = TestSize
+        moi = Inertia1
+        PPR = Teeth
+        TPK = pulse_dist
     End Enum
+
+    ''' <summary>
+    ''' Test info items of the profile: roller diameter (mm), moment of inertia (kg m2) and pulses
+    ''' per revolution.
+    ''' </summary>
+    Public Const SP_TD_TercioL As TD = TD.Diameter1
+    Public Const SP_TD_MomentInertia As TD = TD.Inertia1
+    Public Const SP_TD_PPR As TD = TD.Teeth
 
     Public Enum SI
         TIME
@@ -752,6 +802,24 @@ Module SPVIEW50
     End Enum
 
     ''' <summary>
+    ''' Record-control items of SP_GetRecCtrl and SP_SetRecCtrl, the CTRL codes where one is the
+    ''' other. Item 1 (CTRL.running) is the "test is on" flag; status holds the WM stage.
+    ''' </summary>
+    Public Enum RC
+        autostart = CTRL.AutomaticStart
+        stop_type = CTRL.stopmode
+        status = 13
+        start_chan = CTRL.FrameType + 1
+        start_zv
+        auto_range
+        manual_condition
+    End Enum
+
+    Public Const SP_CI_PPR As Short = CTRL.roller_teeth
+    Public Const SP_CI_rpm_FSC As Short = RC.manual_condition + 1
+    Public Const SP_CI_LPF_5 As Short = CTRL.LPfilter
+
+    ''' <summary>
     ''' SP commands here are single-byte codes below 128. Console commands start at 128, and SP6
     ''' commands run from MIN_KEY to MAX_KEY. Comments giving hex values mark where implicit
     ''' numbering should land. STOP_ has a trailing underscore because Stop is a VB keyword.
@@ -873,8 +941,8 @@ Module SPVIEW50
     Public Declare Function SP_RemoveTest Lib "SPVIEW50.dll" (ByVal test As Short) As Integer
     Public Declare Function SP_LoadTest Lib "SPVIEW50.dll" (ByRef filename As String, ByRef ChannelStr As String) As Integer
     Public Declare Function SP_SaveTest Lib "SPVIEW50.dll" (ByVal test As Short, ByRef filename As String, ByRef Header As String, ByRef ChannelStr As String) As Integer
-    Public Declare Function SP_GetTestInfo Lib "SPVIEW50.dll" (ByVal test As Short, ByVal item As TD, Optional ByRef str As String = "") As Single
-    Public Declare Function SP_SetTestInfo Lib "SPVIEW50.dll" (ByVal test As Short, ByVal item As TD, ByVal newValue As Single, Optional ByRef str As String = "") As Integer
+    Public Declare Function SP_GetTestInfo Lib "SPVIEW50.dll" (ByVal test As Short, ByVal item As TD, Optional ByVal str As String = "") As Single
+    Public Declare Function SP_SetTestInfo Lib "SPVIEW50.dll" (ByVal test As Short, ByVal item As TD, ByVal newValue As Single, Optional ByVal str As String = "") As Integer
     Public Declare Function SP_GetTestCount Lib "SPVIEW50.dll" () As Integer
     Public Declare Function SP_GetTestSize Lib "SPVIEW50.dll" (ByVal test As Short) As Integer
     Public Declare Function SP_SetTestSize Lib "SPVIEW50.dll" (ByVal test As Short, ByVal size As Integer) As Integer
@@ -883,9 +951,9 @@ Module SPVIEW50
 
     Public Declare Function SP_GetHistogram Lib "SPVIEW50.dll" (ByVal idxAs As Short) As Integer
 
-    Public Declare Function SP_AddCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short, ByRef name As String, Optional ByVal color As Integer = -1) As Integer
+    Public Declare Function SP_AddCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short, ByVal name As String, Optional ByVal color As Integer = -1) As Integer
     Public Declare Function SP_RemoveCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short) As Integer
-    Public Declare Function SP_GetCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short, ByVal item As CI, Optional ByRef str As String = "") As Single
+    Public Declare Function SP_GetCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short, ByVal item As CI, Optional ByVal str As String = "") As Single
     ''' <summary>
     ''' The Byte() overloads carry text as UTF-16 bytes. The String overloads of a Declare without
     ''' Unicode or Auto are marshalled as ANSI, so characters outside the current code page survive
@@ -923,7 +991,7 @@ Module SPVIEW50
     End Function
 
     Public Declare Function SP_GetViewOpt Lib "SPVIEW50.dll" (ByVal view As Short, ByVal item As Short, Optional ByRef str As String = "") As Single
-    Public Declare Function SP_SetViewOpt Lib "SPVIEW50.dll" (ByVal view As Short, ByVal item As Short, ByVal newValue As Single, Optional ByRef str As String = "") As Integer
+    Public Declare Function SP_SetViewOpt Lib "SPVIEW50.dll" (ByVal view As Short, ByVal item As Short, ByVal newValue As Single, Optional ByVal str As String = "") As Integer
     Public Declare Function SP_GetReportOpt Lib "SPVIEW50.dll" (ByVal item As Integer, ByRef str As String) As Integer
     Public Declare Function SP_SetReportOpt Lib "SPVIEW50.dll" (ByVal item As Integer, ByVal newValue As Single, Optional ByRef str As String = "") As Integer
     Public Declare Function SP_GetCurPos Lib "SPVIEW50.dll" (ByRef oPos As CUR_POS) As Integer
@@ -959,12 +1027,12 @@ Module SPVIEW50
     Public Declare Function SP_Refresh Lib "SPVIEW50.dll" () As Integer
 
     Public Declare Function SP_GetRemoteHost Lib "SPVIEW50.dll" (ByRef dst As String) As Integer
-    Public Declare Function SP_SetRemoteHost Lib "SPVIEW50.dll" (ByRef host As String, ByVal port As Integer) As Integer
+    Public Declare Function SP_SetRemoteHost Lib "SPVIEW50.dll" (ByVal host As String, ByVal port As Integer) As Integer
 
     Public Declare Function SP_PortOpen Lib "SPVIEW50.dll" (ByVal port As Short) As Integer
-    Public Declare Function SP_PortOutput Lib "SPVIEW50.dll" (ByRef txt As String, ByVal len As Short) As Integer
+    Public Declare Function SP_PortOutput Lib "SPVIEW50.dll" (ByVal txt As String, ByVal len As Short) As Integer
     Public Declare Function SP_PortInput Lib "SPVIEW50.dll" () As Integer
-    Public Declare Function SP_GetCommsString Lib "SPVIEW50.dll" (ByRef dst As String) As Integer
+    Public Declare Function SP_GetCommsString Lib "SPVIEW50.dll" (ByVal dst As String) As Integer
 
     Public Declare Function SP_PortSetMode Lib "SPVIEW50.dll" (ByVal raw_mode As Short) As Integer
     Public Declare Function SP_PortClose Lib "SPVIEW50.dll" () As Integer
@@ -987,8 +1055,8 @@ Module SPVIEW50
     Public Declare Function SP_SimulationTime Lib "SPVIEW50.dll" (ByVal time As Single) As Integer
     Public Declare Function SP_Process Lib "SPVIEW50.dll" (ByVal test As Short, ByVal pos As Integer) As Integer
 
-    Public Declare Function SP_EnumIPs Lib "SPVIEW50.dll" (ByVal options As Integer, ByRef dst As String) As Integer
-    Public Declare Function SP_EnumFilter Lib "SPVIEW50.dll" (ByVal options As Integer, ByRef dst As String, ByRef filter As String) As Integer
+    Public Declare Function SP_EnumIPs Lib "SPVIEW50.dll" (ByVal options As Integer, ByVal dst As String) As Integer
+    Public Declare Function SP_EnumFilter Lib "SPVIEW50.dll" (ByVal options As Integer, ByVal dst As String, ByVal filter As String) As Integer
     Public Declare Function SP_BroadCast Lib "SPVIEW50.dll" (ByRef IP As String) As Integer
 
     Public Declare Function SP_EnquiryConfigData Lib "SPVIEW50.dll" (ByVal item As CONFIG_ID) As Integer

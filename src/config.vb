@@ -6,6 +6,7 @@ Module config
         DISC
         CONN
         DATA
+        OK = CONN
     End Enum
 
     Public Enum BAT_TYPE
@@ -108,13 +109,13 @@ Module config
         _create_zip_files = Val(GetSetting(app_name, "main", "create_zip_files", "0"))
         _create_preview_file = Val(GetSetting(app_name, "main", "create_preview_file", "0"))
 
-        test.main_path = GetSetting(app_name, "main", "main_path", "C:\DYNOTESTS\")
+        test.main_path = GetSetting(app_name, "main", "main_path", Environment.GetFolderPath(Environment.SpecialFolder.Personal) & "\DYNOTESTS\")
         test.work_path = GetSetting(app_name, "main", "work_path", test.main_path)
 
         comms.disable_hm10 = Val(GetSetting(app_name, "main", "disable_hm10", "0"))
         ' Ignores errors when the folder already exists or main_path cannot be entered.
         On Error Resume Next
-        MkDir("C:\DynoTests")
+        MkDir(test.main_path)
         ChDir(test.main_path)
         On Error GoTo 0
 
@@ -128,7 +129,7 @@ Module config
 
         With frmMain
             UpdateMainTittle()
-            .picLogo.Image = Image.FromFile(test.main_path & "\logo-main.png")
+            .picLogo.Image = Image.FromStream(New MemoryStream(File.ReadAllBytes(test.main_path & "\logo-main.png")))
         End With
 
         ObtenerRutaAlbumDeCamara()
@@ -507,8 +508,8 @@ Module config
                     End If
                     ' Waits up to 4 seconds for the connect or wake reply; DoEvents keeps the form
                     ' responsive meanwhile.
-                    ncon = Timer + 4
-                    Do While Timer < ncon
+                    ncon = DateAndTime.Timer + 4
+                    Do While DateAndTime.Timer < ncon
                         Sleep(100)
                         Application.DoEvents()
                         s = SP_LineInput()

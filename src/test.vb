@@ -444,9 +444,9 @@ Module test
             'si la velocidad es inferio a un umbral
             If max < (max_RPM + 100) Then
                 'primera ez
-                If t_out = 0 Then t_out = Timer + STOP_TIMER_VAL
+                If t_out = 0 Then t_out = DateAndTime.Timer + STOP_TIMER_VAL
 
-                If Timer > t_out Then
+                If DateAndTime.Timer > t_out Then
                     EndOfTest(0)
                     If _continuous Then frmMain.tmrNewTest.Enabled = True
                 End If
@@ -987,7 +987,7 @@ Module test
     ''' Starts or restarts the idle deadline config.time_to_off seconds from now.
     ''' </summary>
     Public Sub ClearOffTimer()
-        _offtimer = Timer + config.time_to_off
+        _offtimer = DateAndTime.Timer + config.time_to_off
     End Sub
 
     ''' <summary>
@@ -997,7 +997,7 @@ Module test
     Public Function GetOffTimeout() As Integer
         GetOffTimeout = 1 ' OK
         If config.port <> 1002 Then
-            GetOffTimeout = (Timer < _offtimer)
+            GetOffTimeout = (DateAndTime.Timer < _offtimer)
         End If
     End Function
 

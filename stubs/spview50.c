@@ -1,0 +1,348 @@
+/*
+ * Stand-in for SPVIEW50.dll, the dynamometer library that src/SPVIEW50.vb declares.
+ * Built by src/TestComms.vbproj as libSPVIEW50.so and mapped by src/App.config.
+ * It keeps the tests (channels, samples, test info), computes power, and keeps the
+ * record-control items and view options it is given. Graph drawing is a renderer:
+ * SP_Init, SP_Refresh, SP_Render and SP_SetMode keep what they are handed and draw nothing.
+ * No dyno is attached to this stand-in: the port stays closed.
+ */
+#include <stdlib.h>
+#include <string.h>
+#include <stdint.h>
+
+#define MAX_CHANNELS 256
+#define MAX_ITEMS 256
+#define MAX_TESTS 16
+#define NAME_LEN 64
+#define SAMPLE_TIME 0.02f
+#define PI 3.14159265f
+
+/* Positional codes of src/SPVIEW50.vb */
+enum { CI_NAME = 7, CI_PEAK = 57 };
+enum { TD_INERTIA1 = 10, TD_TESTSIZE = 72 };
+enum { CD_ACCEL = 40, CD_RPM = 48, CD_POWER = 50 };
+
+typedef struct {
+    int used;
+    float item[MAX_ITEMS];
+    int peak_set;
+    char name[NAME_LEN];
+    float *data;
+    int cap;
+} channel_t;
+
+typedef struct {
+    int size;
+    float info[MAX_ITEMS];
+    char info_str[NAME_LEN];
+    channel_t ch[MAX_CHANNELS];
+} test_t;
+
+static test_t grd;                 /* test -1: the defaults for tests added later */
+static test_t *tests[MAX_TESTS];   /* test 0 is the newest */
+static int test_count;
+static int test_sel;
+static float rec_ctrl[MAX_ITEMS];
+static float view_opt[4][MAX_ITEMS];
+static char view_str[4][MAX_ITEMS][8];
+static int mode, init_hwnd;
+static short sel_key;
+static char remote_host[NAME_LEN];
+static int remote_port;
+
+static test_t *get_test(int test)
+{
+    if (test == -1) return &grd;
+    if (test < 0 || test >= test_count) return NULL;
+    return tests[test];
+}
+
+static channel_t *get_ch(test_t *t, int key, int create)
+{
+    if (t == NULL || key < 0 || key >= MAX_CHANNELS) return NULL;
+    if (!t->ch[key].used) {
+        if (!create) return NULL;
+        t->ch[key].used = 1;
+    }
+    return &t->ch[key];
+}
+
+static void copy_out(char *dst, const char *src)
+{
+    /* dst is the caller's buffer: it is filled up to its own length, never beyond */
+    size_t n, i;
+    if (dst == NULL) return;
+    n = strlen(dst);
+    for (i = 0; i < n; i++) dst[i] = (i < strlen(src)) ? src[i] : ' ';
+}
+
+static int grow(channel_t *c, int pos)
+{
+    if (pos < c->cap) return 1;
+    int cap = c->cap ? c->cap : 1024;
+    while (cap <= pos) cap *= 2;
+    float *d = realloc(c->data, sizeof(float) * cap);
+    if (d == NULL) return 0;
+    memset(d + c->cap, 0, sizeof(float) * (cap - c->cap));
+    c->data = d;
+    c->cap = cap;
+    return 1;
+}
+
+static void free_test(test_t *t)
+{
+    int k;
+    for (k = 0; k < MAX_CHANNELS; k++) free(t->ch[k].data);
+    free(t);
+}
+
+int SP_Init(int hwnd) { init_hwnd = hwnd; return 1; }
+int SP_Refresh(void) { return 1; }
+int SP_SetMode(short m) { mode = m; return 1; }
+int SP_GetMode(void) { return mode; }
+int SP_SetSelKey(short key) { sel_key = key; return 1; }
+int SP_GetSelKey(void) { return sel_key; }
+int SP_GetTestSel(void) { return test_sel; }
+int SP_SetTestSel(short test) { test_sel = test; return 1; }
+
+int SP_Render(short view, int hdc, short test, int ox, int oy, int w, int h, int pos)
+{
+    (void)view; (void)hdc; (void)test; (void)ox; (void)oy; (void)w; (void)h; (void)pos;
+    return 1;
+}
+
+int SP_SetXname(const unsigned char *units) { (void)units; return 1; }
+
+int SP_SetViewOpt(short view, short item, float v, const char *str)
+{
+    if (view < 0 || view >= 4 || item < 0 || item >= MAX_ITEMS) return 0;
+    view_opt[view][item] = v;
+    if (str != NULL) {
+        strncpy(view_str[view][item], str, sizeof view_str[0][0] - 1);
+        view_str[view][item][sizeof view_str[0][0] - 1] = 0;
+    }
+    return 1;
+}
+
+float SP_GetViewOpt(short view, short item, char *str)
+{
+    if (view < 0 || view >= 4 || item < 0 || item >= MAX_ITEMS) return 0;
+    copy_out(str, view_str[view][item]);
+    return view_opt[view][item];
+}
+
+int SP_AddTest(int length)
+{
+    test_t *t = calloc(1, sizeof(test_t));
+    int k;
+    if (t == NULL) return -1;
+    memcpy(t->info, grd.info, sizeof t->info);
+    for (k = 0; k < MAX_CHANNELS; k++)
+        if (grd.ch[k].used) {
+            memcpy(t->ch[k].item, grd.ch[k].item, sizeof t->ch[k].item);
+            memcpy(t->ch[k].name, grd.ch[k].name, NAME_LEN);
+        }
+    t->size = length > 0 ? length : 0;
+    if (test_count == MAX_TESTS) free_test(tests[--test_count]);
+    memmove(tests + 1, tests, sizeof(test_t *) * test_count);
+    tests[0] = t;
+    test_count++;
+    return 0;
+}
+
+int SP_RemoveTest(short test)
+{
+    if (test < 0 || test >= test_count) return 0;
+    free_test(tests[test]);
+    memmove(tests + test, tests + test + 1, sizeof(test_t *) * (test_count - test - 1));
+    test_count--;
+    return 1;
+}
+
+int SP_GetTestCount(void) { return test_count; }
+
+int SP_GetTestSize(short test)
+{
+    test_t *t = get_test(test);
+    return t ? t->size : 0;
+}
+
+int SP_SetTestSize(short test, int size)
+{
+    test_t *t = get_test(test);
+    if (t == NULL || size < 0) return 0;
+    t->size = size;
+    return 1;
+}
+
+float SP_GetTestInfo(short test, int item, char *str)
+{
+    test_t *t = get_test(test);
+    if (t == NULL || item < 0 || item >= MAX_ITEMS) return 0;
+    if (item == TD_TESTSIZE) return (float)t->size;
+    copy_out(str, item == 0 ? t->info_str : "");
+    return t->info[item];
+}
+
+int SP_SetTestInfo(short test, int item, float v, const char *str)
+{
+    test_t *t = get_test(test);
+    if (t == NULL || item < 0 || item >= MAX_ITEMS) return 0;
+    if (item == TD_TESTSIZE) return SP_SetTestSize(test, (int)v);
+    t->info[item] = v;
+    if (item == 0 && str != NULL) {
+        strncpy(t->info_str, str, NAME_LEN - 1);
+        t->info_str[NAME_LEN - 1] = 0;
+    }
+    return 1;
+}
+
+int SP_AddCh(short test, short key, const char *name, int color)
+{
+    test_t *t = get_test(test);
+    channel_t *c = get_ch(t, key, 1);
+    if (c == NULL) return 0;
+    if (name != NULL) {
+        strncpy(c->name, name, NAME_LEN - 1);
+        c->name[NAME_LEN - 1] = 0;
+    }
+    if (color != -1) c->item[54] = (float)color;
+    return 1;
+}
+
+int SP_RemoveCh(short test, short key)
+{
+    test_t *t = get_test(test);
+    channel_t *c = get_ch(t, key, 0);
+    if (c == NULL) return 0;
+    free(c->data);
+    memset(c, 0, sizeof *c);
+    return 1;
+}
+
+static float peak_of(test_t *t, channel_t *c)
+{
+    float p = 0;
+    int i;
+    for (i = 0; i < t->size && i < c->cap; i++)
+        if (i == 0 || c->data[i] > p) p = c->data[i];
+    return p;
+}
+
+float SP_GetCh(short test, short key, int item, char *str)
+{
+    test_t *t = get_test(test);
+    channel_t *c = get_ch(t, key, 0);
+    if (c == NULL || item < 0 || item >= MAX_ITEMS) return 0;
+    if (item == CI_NAME) { copy_out(str, c->name); return 0; }
+    if (item == CI_PEAK && !c->peak_set) return peak_of(t, c);
+    return c->item[item];
+}
+
+/* The 4-argument form leaves str16 undefined: it is read only for the name, which the
+ * caller passes as UTF-16 bytes without a terminator (at most NAME_LEN - 1 characters). */
+int SP_SetCh(short test, short key, int item, float v, const unsigned char *str16)
+{
+    test_t *t = get_test(test);
+    channel_t *c = get_ch(t, key, 1);
+    if (c == NULL || item < 0 || item >= MAX_ITEMS) return 0;
+    if (item == CI_NAME) {
+        int i;
+        for (i = 0; i < NAME_LEN - 1 && str16 && (str16[2 * i] || str16[2 * i + 1]); i++)
+            c->name[i] = str16[2 * i + 1] ? '?' : (char)str16[2 * i];
+        c->name[i] = 0;
+        return 1;
+    }
+    if (item == CI_PEAK) c->peak_set = 1;
+    c->item[item] = v;
+    return 1;
+}
+
+int SP_SetDataMatrix(short test, int pos, short key, float v)
+{
+    test_t *t = get_test(test);
+    channel_t *c = get_ch(t, key, 1);
+    if (c == NULL || pos < 0 || !grow(c, pos)) return 0;
+    c->data[pos] = v;
+    c->peak_set = 0;
+    return 1;
+}
+
+float SP_GetDataMatrix(short test, int pos, short key)
+{
+    test_t *t = get_test(test);
+    channel_t *c = get_ch(t, key, 0);
+    if (c == NULL || pos < 0 || pos >= c->cap) return 0;
+    return c->data[pos];
+}
+
+float SP_GetDataMatrixF(short test, int pos, short key) { return SP_GetDataMatrix(test, pos, key); }
+
+/* Power in W from the RPM channel and the test's moment of inertia (kg m2):
+ * P = I * w * dw/dt with w = rpm * 2 pi / 60 and samples SAMPLE_TIME apart.
+ * The accel channel gets dw/dt in rad/s2. */
+int SP_HPcalculate(short test, short opt)
+{
+    test_t *t = get_test(test);
+    channel_t *rpm;
+    int i, n;
+    (void)opt;
+    if (t == NULL || t == &grd) return 0;
+    rpm = get_ch(t, CD_RPM, 0);
+    if (rpm == NULL) return 0;
+    n = t->size;
+    for (i = 0; i < n; i++) {
+        int a = i > 0 ? i - 1 : i, b = i < n - 1 ? i + 1 : i;
+        float w = SP_GetDataMatrix(test, i, CD_RPM) * 2 * PI / 60;
+        float dw = b > a ? (SP_GetDataMatrix(test, b, CD_RPM) - SP_GetDataMatrix(test, a, CD_RPM)) * 2 * PI / 60 / ((b - a) * SAMPLE_TIME) : 0;
+        SP_SetDataMatrix(test, i, CD_ACCEL, dw);
+        SP_SetDataMatrix(test, i, CD_POWER, t->info[TD_INERTIA1] * w * dw);
+    }
+    return 1;
+}
+
+int SP_Process(short test, int pos)
+{
+    test_t *t = get_test(test);
+    if (t == NULL) return 0;
+    if (pos >= 0 && pos > t->size) t->size = pos;
+    return 1;
+}
+
+float SP_GetRecCtrl(short item)
+{
+    if (item < 0 || item >= MAX_ITEMS) return 0;
+    return rec_ctrl[item];
+}
+
+int SP_SetRecCtrl(short item, float v)
+{
+    if (item < 0 || item >= MAX_ITEMS) return 0;
+    rec_ctrl[item] = v;
+    return 1;
+}
+
+/* The port: no dyno is attached, so it stays closed and every port call reports that. */
+int SP_SetRemoteHost(const char *host, int port)
+{
+    if (host != NULL) {
+        strncpy(remote_host, host, NAME_LEN - 1);
+        remote_host[NAME_LEN - 1] = 0;
+    }
+    remote_port = port;
+    return 1;
+}
+
+int SP_PortOpen(short port) { (void)port; return 0; }
+int SP_PortClose(void) { return 0; }
+int SP_PortGetStatus(void) { return 0; }
+int SP_PortSetMode(short raw_mode) { (void)raw_mode; return -1; }
+int SP_PortOutput(const char *txt, short len) { (void)txt; (void)len; return -1; }
+int SP_PortInput(void) { return -1; }
+int SP_GetCommsString(char *dst) { (void)dst; return 0; }
+int SP_EnumIPs(int options, char *dst) { (void)options; copy_out(dst, ""); return 0; }
+int SP_EnumFilter(int options, char *dst, const char *filter) { (void)options; (void)filter; copy_out(dst, ""); return 0; }
+
+float SP_GetChValue(short key, short *raw) { (void)key; if (raw) *raw = 0; return 0; }
+short SP_GetChTimeout(short key) { (void)key; return 0; }
+int SP_GetPosition(float *lon, float *lat) { *lon = 0; *lat = 0; return 0; }
