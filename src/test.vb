@@ -299,7 +299,7 @@ Module test
     Private Sub DeleteFilesbyExt(ByVal filename As String, ByVal ext As String)
         Dim subdir As String = GetLocalPath(filename)
         If subdir = "" Then subdir = work_path
-        filename = System.IO.Path.GetFileNameWithoutExtension(filename) & ext
+        filename = System.IO.Path.GetFileNameWithoutExtension(GetOnlyName(filename)) & ext
         ' The pattern is the report name plus ext, e.g. "Test_000012*.jpg", so numbered photos
         ' match too; .zip files are never deleted.
         For Each filepath As String In Directory.GetFiles(subdir, filename)
@@ -625,6 +625,7 @@ Module test
 
     Private Function GetLocalPath(ByVal fullfilename As String) As String
         GetLocalPath = ""
+        fullfilename = Replace(fullfilename, "/", "\") ' a file dialog here gives "/" paths
         While InStr(fullfilename, "\") <> 0
             GetLocalPath = GetLocalPath & config.parse(fullfilename, "\") & "\"
         End While
@@ -633,6 +634,7 @@ Module test
 
     Private Function GetOnlyName(ByVal fullfilename As String) As String
         ' Obtener el Name.ext de un filename (path\name.ext) 
+        fullfilename = Replace(fullfilename, "/", "\")
         While InStr(fullfilename, "\") <> 0
             config.parse(fullfilename, "\")
         End While
@@ -817,7 +819,11 @@ Module test
 
         Try
             ' Obtener la propiedad de la imagen
-            Dim propItem As System.Drawing.Imaging.PropertyItem = img.GetPropertyItem(orientationProperty)
+            ' Read from the file: an image loaded from a stream here carries no EXIF properties.
+            Dim propItem As System.Drawing.Imaging.PropertyItem
+            Using fileimg As Image = Image.FromFile(Replace(imagePath, "\", "/"))
+                propItem = fileimg.GetPropertyItem(orientationProperty)
+            End Using
 
             ' Obtener el valor de la etiqueta 
             Dim orientation As Integer = propItem.Value(0)
@@ -849,11 +855,10 @@ Module test
                     ' Rotado 270 grados en sentido horario
                     img.RotateFlip(RotateFlipType.Rotate270FlipNone)
             End Select
-        Catch ex As ArgumentException
+        Catch ex As Exception ' Mono reports a missing property as Exception
             'La imagen no tiene la etiqueta EXIF de orientación
             Console.WriteLine("No se encontraron metadatos EXIF de orientación en la imagen.")
         End Try
-        Console.ReadLine()
     End Function
 
     ''' <summary>
@@ -916,7 +921,9 @@ Module test
         g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
         Report.PrintReport(g, False)
-        bmp.Save(filename & "_preview.png", System.Drawing.Imaging.ImageFormat.Png)
+        Using fs As FileStream = File.Create(filename & "_preview.png")
+            bmp.Save(fs, System.Drawing.Imaging.ImageFormat.Png)
+        End Using
         g.Dispose()
         bmp.Dispose()
     End Sub

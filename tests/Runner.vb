@@ -22,6 +22,94 @@ Module Runner
         Return f
     End Function
 
+    ''' <summary>
+    ''' Calls one of the form's own event handlers, as the key, click or edit would.
+    ''' </summary>
+    Public Sub Raise(ByVal target As Object, ByVal handler As String, Optional ByVal e As EventArgs = Nothing)
+        target.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(target, New Object() {target, If(e, EventArgs.Empty)})
+    End Sub
+
+    Public Sub Press(ByVal f As Form, ByVal key As Keys)
+        Raise(f, f.Name & "_KeyDown", New KeyEventArgs(key))
+    End Sub
+
+    ''' <summary>
+    ''' What a command prints.
+    ''' </summary>
+    Public Function Run(ByVal command As String, ByVal args As String) As String
+        Using p As Process = Process.Start(New ProcessStartInfo(command, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return p.StandardOutput.ReadToEnd()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The texts of the message boxes answered so far.
+    ''' </summary>
+    Public Shown As New List(Of String)
+    Private ReadOnly answers As New Queue(Of String)
+    Private WithEvents dialogTimer As New Timer With {.Interval = 100}
+
+    ''' <summary>
+    ''' Answers the next dialogs that open, in turn, as a person would: a message box with its
+    ''' button ("Yes", "No", "Cancel", "OK"), a file dialog with "file:" and the path, a folder
+    ''' dialog with "folder:" and the name of a folder it shows.
+    ''' </summary>
+    Public Sub Answer(ByVal ParamArray replies() As String)
+        For Each r As String In replies
+            answers.Enqueue(r)
+        Next
+        dialogTimer.Start()
+    End Sub
+
+    Private Iterator Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
+        For Each c As Control In parent.Controls
+            Yield c
+            For Each d As Control In AllControls(c)
+                Yield d
+            Next
+        Next
+    End Function
+
+    Private Sub Click(ByVal dialog As Form, ByVal text As String)
+        For Each b As Button In AllControls(dialog).OfType(Of Button)()
+            If b.Text.Replace("&", "") = text Then b.PerformClick() : Exit Sub
+        Next
+        Throw New Exception("no button " & text)
+    End Sub
+
+    Private Sub dialogTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles dialogTimer.Tick
+        If answers.Count = 0 Then dialogTimer.Stop() : Exit Sub
+        Dim dialog As Form = Nothing
+        For Each f As Form In Application.OpenForms
+            If f.Modal And f.Visible Then dialog = f
+        Next
+        If dialog Is Nothing Then Exit Sub
+        Dim reply As String = answers.Dequeue()
+        Dim msg As Reflection.FieldInfo = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If msg IsNot Nothing Then
+            Shown.Add(CStr(msg.GetValue(dialog)))
+            Click(dialog, reply)
+        ElseIf reply.StartsWith("file:") Then
+            AllControls(dialog).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = reply.Substring(5)
+            Click(dialog, If(AllControls(dialog).OfType(Of Button)().Any(Function(b) b.Text = "Save"), "Save", "Open"))
+        ElseIf reply.StartsWith("folder:") Then
+            Dim tree As TreeView = AllControls(dialog).OfType(Of TreeView)().First()
+            tree.SelectedNode = FindNode(tree.Nodes, reply.Substring(7))
+            Click(dialog, "OK")
+        Else
+            Click(dialog, reply)
+        End If
+    End Sub
+
+    Private Function FindNode(ByVal nodes As TreeNodeCollection, ByVal text As String) As TreeNode
+        For Each n As TreeNode In nodes
+            If n.Text = text Then Return n
+            Dim found As TreeNode = FindNode(n.Nodes, text)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
     Function Main(ByVal args() As String) As Integer
         Dim tests As New Dictionary(Of String, Reflection.MethodInfo)
         For Each t As Type In GetType(Runner).Assembly.GetTypes()

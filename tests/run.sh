@@ -6,7 +6,7 @@ cd "$(dirname "$0")/.."
 dotnet build tests/TestComms.Tests.vbproj -nologo -v q || exit 1
 exe=src/bin/Debug/net48/TestComms.Tests.exe
 passed=0; failed=0
-for name in $(mono "$exe" --list); do
+for name in ${1:-$(mono "$exe" --list)}; do
   home=$(mktemp -d)
   if HOME="$home" MONO_IOMAP=all timeout 120 xvfb-run -a -s "-screen 0 1600x900x24" mono --debug "$exe" "$name" > "$home/out.txt" 2>&1; then
     echo "PASS $name"; passed=$((passed + 1))
