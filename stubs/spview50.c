@@ -4,11 +4,16 @@
  * It keeps the tests (channels, samples, test info), computes power, and keeps the
  * record-control items and view options it is given. Graph drawing is a renderer:
  * SP_Init, SP_Refresh, SP_Render and SP_SetMode keep what they are handed and draw nothing.
- * No dyno is attached to this stand-in: the port stays closed.
+ * The dyno behind the port is a device: a plain stand-in dyno, set by environment variables
+ * (README), plays a run from a file, answers the serial number, the AT commands and the GPS
+ * position. The recorder and the live values are this library's own work.
  */
 #include <stdlib.h>
 #include <string.h>
 #include <stdint.h>
+#include <stdio.h>
+#include <ctype.h>
+#include <time.h>
 
 #define MAX_CHANNELS 256
 #define MAX_ITEMS 256
@@ -33,6 +38,8 @@ typedef struct {
 
 typedef struct {
     int size;
+    short order[MAX_CHANNELS];     /* the keys in the order SP_AddCh added them */
+    int norder;
     float info[MAX_ITEMS];
     char info_str[NAME_LEN];
     channel_t ch[MAX_CHANNELS];
@@ -201,7 +208,10 @@ int SP_AddCh(short test, short key, const char *name, int color)
 {
     test_t *t = get_test(test);
     channel_t *c = get_ch(t, key, 1);
+    int i;
     if (c == NULL) return 0;
+    for (i = 0; i < t->norder && t->order[i] != key; i++) ;
+    if (i == t->norder) t->order[t->norder++] = key;
     if (name != NULL) {
         strncpy(c->name, name, NAME_LEN - 1);
         c->name[NAME_LEN - 1] = 0;
@@ -309,20 +319,155 @@ int SP_Process(short test, int pos)
     return 1;
 }
 
-float SP_GetRecCtrl(short item)
+/* ---- The recorder ---- */
+enum { RC_RUNNING = 1, RC_AUTOSTART = 11, RC_STATUS = 13, RC_START_CHAN = 124, RC_START_ZV = 125,
+       RC_MANUAL = 127, TD_COUNT = 64, CD_CUSTOM15 = 239, CD_BATTERY = 74 };
+enum { WM_START = 5, WM_START_PAUSE = 8, WM_RECORD = 9, WM_END_NOW = 11 };
+
+static float live[MAX_CHANNELS];   /* the last sample's values, by channel key */
+static int frame;                  /* the frame counter of the last sample */
+
+static void set_status(float v)
 {
-    if (item < 0 || item >= MAX_ITEMS) return 0;
-    return rec_ctrl[item];
+    if (v == WM_RECORD && rec_ctrl[RC_MANUAL] == 1) v = WM_END_NOW;   /* manual stop */
+    rec_ctrl[RC_STATUS] = v;
+    if (v != WM_START_PAUSE && v != WM_RECORD) rec_ctrl[RC_RUNNING] = 0;
 }
+
+static void record(void)
+{
+    test_t *t = test_count ? tests[0] : NULL;
+    int status = (int)rec_ctrl[RC_STATUS], pos, n;
+    if (t == NULL) return;
+    if (status == WM_START && rec_ctrl[RC_AUTOSTART] != 0) {
+        int idx = (int)rec_ctrl[RC_START_CHAN];
+        int key = idx >= 0 && idx < t->norder ? t->order[idx] : CD_RPM;
+        if (live[key] <= rec_ctrl[RC_START_ZV]) return;
+        set_status(status = WM_START_PAUSE);
+        t->info[TD_COUNT] = 0;
+    }
+    if (status != WM_START_PAUSE && status != WM_RECORD) return;
+    pos = (int)t->info[TD_COUNT];
+    /* A frame that follows lost ones is repeated in their places, so that samples stay
+     * SAMPLE_TIME apart. */
+    n = pos > 0 ? (frame - (int)SP_GetDataMatrix(0, pos - 1, CD_CUSTOM15) + 256) % 256 : 1;
+    for (n = n < 1 ? 1 : n; n > 0; n--, pos++) {
+        SP_SetDataMatrix(0, pos, CD_RPM, live[CD_RPM]);
+        SP_SetDataMatrix(0, pos, CD_POWER, live[CD_POWER]);
+        SP_SetDataMatrix(0, pos, CD_ACCEL, live[CD_ACCEL]);
+        SP_SetDataMatrix(0, pos, CD_CUSTOM15, (float)frame);
+    }
+    t->info[TD_COUNT] = pos;
+    if (pos > t->size) t->size = pos;
+}
+
+float SP_GetRecCtrl(short item);
 
 int SP_SetRecCtrl(short item, float v)
 {
     if (item < 0 || item >= MAX_ITEMS) return 0;
-    rec_ctrl[item] = v;
+    SP_GetRecCtrl(0);   /* samples due so far are taken first */
+    if (item == RC_STATUS) set_status(v);
+    else rec_ctrl[item] = v;
     return 1;
 }
 
-/* The port: no dyno is attached, so it stays closed and every port call reports that. */
+/* ---- The stand-in dyno and the port ---- */
+static int port_open, raw_mode, playing, run_len, run_pos;
+static float *run_rpm, *run_volts;   /* the run file; a negative rpm is a lost frame */
+static double next_sample;           /* when the dyno sends its next sample, in seconds */
+static char raw_in[4096], strings[8][128];
+static int raw_len, raw_pos, nstrings;
+
+static double now(void)
+{
+    struct timespec ts;
+    clock_gettime(CLOCK_MONOTONIC, &ts);
+    return ts.tv_sec + ts.tv_nsec / 1e9;
+}
+
+static const char *setting(const char *name, const char *dflt)
+{
+    const char *v = getenv(name);
+    return v && *v ? v : dflt;
+}
+
+static void load_run(void)
+{
+    FILE *f = fopen(setting("SPVIEW50_RUN", ""), "r");
+    char line[128];
+    run_len = 0;
+    if (f == NULL) return;
+    while (fgets(line, sizeof line, f)) {
+        float rpm, volts = (float)atof(setting("SPVIEW50_VOLTS", "3.9"));
+        char *p = line;
+        while (isspace((unsigned char)*p)) p++;
+        if (*p == '#' || *p == 0) continue;
+        if (strncmp(p, "lost", 4) == 0) rpm = -1;
+        else if (sscanf(p, "%f;%f", &rpm, &volts) < 1) continue;
+        run_rpm = realloc(run_rpm, sizeof(float) * (run_len + 1));
+        run_volts = realloc(run_volts, sizeof(float) * (run_len + 1));
+        run_rpm[run_len] = rpm;
+        run_volts[run_len++] = volts;
+    }
+    fclose(f);
+}
+
+/* One sample of the dyno: the run while it plays, else idle at 0 rpm. */
+static void sample(void)
+{
+    float rpm = 0, volts = (float)atof(setting("SPVIEW50_VOLTS", "3.9"));
+    float w0 = live[CD_RPM] * 2 * PI / 60, w, dw;
+    frame = (frame + 1) % 256;
+    if (playing && run_pos < run_len) {
+        rpm = run_rpm[run_pos];
+        volts = run_volts[run_pos++];
+        if (rpm < 0) return;   /* lost on the way */
+    } else playing = 0;
+    w = rpm * 2 * PI / 60;
+    dw = (w - w0) / SAMPLE_TIME;
+    live[CD_RPM] = rpm;
+    live[CD_ACCEL] = dw;
+    live[CD_POWER] = grd.info[TD_INERTIA1] * w * dw;
+    live[CD_BATTERY] = volts;
+    record();
+}
+
+/* The samples that are due by now; after a long pause, at most a minute of them. */
+static void pump(void)
+{
+    double t = now();
+    if (!port_open) return;
+    if (next_sample < t - 60) next_sample = t - 60;
+    while (next_sample <= t) {
+        sample();
+        next_sample += SAMPLE_TIME;
+    }
+}
+
+float SP_GetRecCtrl(short item)
+{
+    pump();
+    if (item < 0 || item >= MAX_ITEMS) return 0;
+    return rec_ctrl[item];
+}
+
+static void reply_raw(const char *txt)
+{
+    size_t n = strlen(txt);
+    if (raw_len + n + 2 > sizeof raw_in) return;
+    memcpy(raw_in + raw_len, txt, n);
+    memcpy(raw_in + raw_len + n, "\r\n", 2);
+    raw_len += n + 2;
+}
+
+static void reply_string(const char *txt)
+{
+    if (nstrings == 8) return;
+    strncpy(strings[nstrings], txt, sizeof strings[0] - 1);
+    strings[nstrings++][sizeof strings[0] - 1] = 0;
+}
+
 int SP_SetRemoteHost(const char *host, int port)
 {
     if (host != NULL) {
@@ -333,16 +478,99 @@ int SP_SetRemoteHost(const char *host, int port)
     return 1;
 }
 
-int SP_PortOpen(short port) { (void)port; return 0; }
-int SP_PortClose(void) { return 0; }
-int SP_PortGetStatus(void) { return 0; }
-int SP_PortSetMode(short raw_mode) { (void)raw_mode; return -1; }
-int SP_PortOutput(const char *txt, short len) { (void)txt; (void)len; return -1; }
-int SP_PortInput(void) { return -1; }
-int SP_GetCommsString(char *dst) { (void)dst; return 0; }
+/* Whatever port is opened (COM number, 1000 simulation, 1002 cable, 1003 Bluetooth), the
+ * stand-in dyno answers on it. */
+int SP_PortOpen(short port)
+{
+    (void)port;
+    if (!port_open) next_sample = now();
+    port_open = 1;
+    return 1;
+}
+
+int SP_PortClose(void)
+{
+    port_open = raw_mode = playing = 0;
+    raw_len = raw_pos = nstrings = 0;
+    memset(live, 0, sizeof live);
+    return 1;
+}
+
+int SP_PortGetStatus(void) { return port_open ? 2 : 0; }
+
+int SP_PortSetMode(short m)
+{
+    int old = raw_mode;
+    pump();
+    if (m >= 0) raw_mode = m;
+    return old;
+}
+
+/* The dyno's commands: "R" plays the run, "S" or " " stops it, "N" asks the serial number;
+ * the Bluetooth adapter answers the AT commands. */
+int SP_PortOutput(const char *txt, short len)
+{
+    char cmd[128], buf[160];
+    if (!port_open) return -1;
+    pump();
+    snprintf(cmd, sizeof cmd, "%.*s", len, txt ? txt : "");
+    if (strncmp(cmd, "AT", 2) == 0) {
+        if (strncmp(cmd, "AT+CON", 6) == 0 || strncmp(cmd, "AT+CAN", 6) == 0) {
+            SP_SetRemoteHost(cmd + 6, remote_port);
+            snprintf(buf, sizeof buf, "OK+CONN:%s", remote_host);
+        } else if (strncmp(cmd, "AT+ROLE", 7) == 0) snprintf(buf, sizeof buf, "OK+Set:%s", cmd + 7);
+        else snprintf(buf, sizeof buf, "OK+CONN:%s", remote_host);
+        reply_raw(buf);
+    } else if (strcmp(cmd, "R") == 0) {
+        load_run();
+        run_pos = 0;
+        playing = 1;
+    } else if (strcmp(cmd, "S") == 0 || strcmp(cmd, " ") == 0) playing = 0;
+    else if (strcmp(cmd, "N") == 0) {
+        snprintf(buf, sizeof buf, "%%SN:%s, %s", setting("SPVIEW50_SERIAL", "0001"), "SPX");
+        reply_string(buf);
+    }
+    return len;
+}
+
+int SP_PortInput(void)
+{
+    if (raw_pos >= raw_len) { raw_len = raw_pos = 0; return -1; }
+    return (unsigned char)raw_in[raw_pos++];
+}
+
+/* The next string the dyno sent; with none, the buffer is left blank. */
+int SP_GetCommsString(char *dst)
+{
+    pump();
+    if (nstrings == 0) { copy_out(dst, ""); return 0; }
+    copy_out(dst, strings[0]);
+    memmove(strings, strings + 1, sizeof strings[0] * --nstrings);
+    return 1;
+}
+
 int SP_EnumIPs(int options, char *dst) { (void)options; copy_out(dst, ""); return 0; }
 int SP_EnumFilter(int options, char *dst, const char *filter) { (void)options; (void)filter; copy_out(dst, ""); return 0; }
 
-float SP_GetChValue(short key, short *raw) { (void)key; if (raw) *raw = 0; return 0; }
-short SP_GetChTimeout(short key) { (void)key; return 0; }
-int SP_GetPosition(float *lon, float *lat) { *lon = 0; *lat = 0; return 0; }
+float SP_GetChValue(short key, short *raw)
+{
+    float v;
+    pump();
+    v = key >= 0 && key < MAX_CHANNELS ? live[key] : 0;
+    if (raw) *raw = (short)v;
+    return v;
+}
+
+/* Nonzero while samples arrive. */
+short SP_GetChTimeout(short key)
+{
+    (void)key;
+    pump();
+    return port_open ? 1 : 0;
+}
+
+int SP_GetPosition(float *lon, float *lat)
+{
+    if (sscanf(setting("SPVIEW50_GPS", "0;0"), "%f;%f", lon, lat) != 2) *lon = *lat = 0;
+    return 1;
+}

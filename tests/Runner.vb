@@ -34,6 +34,36 @@ Module Runner
     End Sub
 
     ''' <summary>
+    ''' Lets the program run (timers, dialogs) until the condition holds, for at most the seconds given.
+    ''' </summary>
+    Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal seconds As Double, ByVal what As String)
+        Dim limit As Date = Now.AddSeconds(seconds)
+        Do Until condition()
+            If Now > limit Then Throw New Exception("timed out waiting for " & what)
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Names a run for the stand-in dyno to play: rpm up to top over the seconds given, held, then
+    ''' down; lost frames where asked.
+    ''' </summary>
+    Public Sub DynoRun(ByVal top As Single, Optional ByVal seconds As Double = 3, Optional ByVal lost As Integer = 0)
+        Dim lines As New List(Of String)
+        Dim up As Integer = CInt(seconds / 0.02)
+        For i As Integer = 0 To up - 1
+            lines.Add(If(i >= up \ 2 And i < up \ 2 + lost, "lost", Str(top * i / up) & ";3.9"))
+        Next
+        For i As Integer = 0 To 249
+            lines.Add(Str(top) & ";3.9")
+        Next
+        Dim file As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllLines(file, lines)
+        Environment.SetEnvironmentVariable("SPVIEW50_RUN", file)
+    End Sub
+
+    ''' <summary>
     ''' What a command prints.
     ''' </summary>
     Public Function Run(ByVal command As String, ByVal args As String) As String

@@ -8,10 +8,10 @@ exe=src/bin/Debug/net48/TestComms.Tests.exe
 passed=0; failed=0
 for name in ${1:-$(mono "$exe" --list)}; do
   home=$(mktemp -d)
-  if HOME="$home" MONO_IOMAP=all timeout 120 xvfb-run -a -s "-screen 0 1600x900x24" mono --debug "$exe" "$name" > "$home/out.txt" 2>&1; then
+  if HOME="$home" MONO_IOMAP=all timeout 120 xvfb-run -a -s "-screen 0 1920x1080x24" mono --debug "$exe" "$name" > "$home/out.txt" 2>&1; then
     echo "PASS $name"; passed=$((passed + 1))
   else
-    echo "FAIL $name"; sed 's/^/    /' "$home/out.txt" | head -40; failed=$((failed + 1))
+    echo "FAIL $name"; grep -v "^  *at " "$home/out.txt" | sed "s/^/    /" | head -40; failed=$((failed + 1))
   fi
   rm -rf "$home"
 done
