@@ -11,7 +11,7 @@ Module GAUGE_DLL
     ''' <summary>
     ''' A Declare without Unicode passes these strings as ANSI.
     ''' </summary>
-    Declare Function DD_Set_Text Lib "GAUGE50.dll" (ByVal ctrlId As Short, ByVal newText As String, ByVal newUnits As String) As Integer
+    Declare Function DD_Set_Text Lib "GAUGE50.dll" (ByVal ctrlId As Short, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal newText As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal newUnits As String) As Integer
 
     Declare Function DD_Set_Prop Lib "GAUGE50.dll" (ByVal ctrlId As Short, ByVal propId As Short, ByVal newValue As Single) As Integer
     Declare Function DD_Get_Prop Lib "GAUGE50.dll" (ByVal ctrlId As Short, ByVal propId As Short) As Single

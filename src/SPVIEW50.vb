@@ -951,7 +951,7 @@ Module SPVIEW50
 
     Public Declare Function SP_GetHistogram Lib "SPVIEW50.dll" (ByVal idxAs As Short) As Integer
 
-    Public Declare Function SP_AddCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short, ByVal name As String, Optional ByVal color As Integer = -1) As Integer
+    Public Declare Function SP_AddCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal name As String, Optional ByVal color As Integer = -1) As Integer
     Public Declare Function SP_RemoveCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short) As Integer
     Public Declare Function SP_GetCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short, ByVal item As CI, Optional ByVal str As String = "") As Single
     ''' <summary>

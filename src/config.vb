@@ -687,7 +687,7 @@ Module config
         If (ruta_album_camara <> "" And System.IO.Directory.Exists(ruta_album_camara)) Then Exit Sub
 
         'Si la ruta ya existen es que el usuario no ha cambiado la ubicación
-        ruta_album_camara = System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyPictures) & "\Camera Roll"
+        ruta_album_camara = System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyPictures), "Camera Roll")
         If System.IO.Directory.Exists(ruta_album_camara) Then Exit Sub
 
         'Si hemos llegado hasta aquí quiere decir que la ruta no existe, el motivo

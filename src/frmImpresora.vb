@@ -99,6 +99,8 @@ doError:
         If Err.Number Then GoTo doError
 
         ppv.Document = doc
+        ' Mono's preview leaves its own print controller on the document: print through the printer.
+        doc.PrintController = New PrintControllerWithStatusDialog(New Printing.StandardPrintController())
         ppv.Document.Print()
         Exit Sub
 

@@ -228,6 +228,8 @@ Public Class frmMain
     Dim obj As New frmImpresora
 
     obj.ShowDialog()
+    ' The landscape button closes the preview so that it is built again in the new orientation.
+    If obj.reloadme Then Call Imprimir()
 
     obj = Nothing
 
@@ -346,7 +348,7 @@ Public Class frmMain
     ReloadLanguage()
   End Sub
 
-  Private Sub mnItaliano_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Private Sub mnItaliano_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnItaliano.Click
     Call UntickLanguages()
     idioma = "Italiano"
     mnItaliano.Checked = True

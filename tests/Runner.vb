@@ -76,13 +76,18 @@ Module Runner
     ''' The texts of the message boxes answered so far.
     ''' </summary>
     Public Shown As New List(Of String)
+    ''' <summary>
+    ''' The dialogs answered so far.
+    ''' </summary>
+    Public Dialogs As New List(Of Form)
     Private ReadOnly answers As New Queue(Of String)
     Private WithEvents dialogTimer As New Timer With {.Interval = 100}
 
     ''' <summary>
     ''' Answers the next dialogs that open, in turn, as a person would: a message box with its
     ''' button ("Yes", "No", "Cancel", "OK"), a file dialog with "file:" and the path, a folder
-    ''' dialog with "folder:" and the name of a folder it shows.
+    ''' dialog with "folder:" and the name of a folder it shows, a window of the program's with
+    ''' "click:" and the name of its button, or "close".
     ''' </summary>
     Public Sub Answer(ByVal ParamArray replies() As String)
         For Each r As String In replies
@@ -114,6 +119,7 @@ Module Runner
             If f.Modal And f.Visible Then dialog = f
         Next
         If dialog Is Nothing Then Exit Sub
+        If Not Dialogs.Contains(dialog) Then Dialogs.Add(dialog)
         Dim reply As String = answers.Dequeue()
         Dim msg As Reflection.FieldInfo = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         If msg IsNot Nothing Then
@@ -122,6 +128,10 @@ Module Runner
         ElseIf reply.StartsWith("file:") Then
             AllControls(dialog).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = reply.Substring(5)
             Click(dialog, If(AllControls(dialog).OfType(Of Button)().Any(Function(b) b.Text = "Save"), "Save", "Open"))
+        ElseIf reply.StartsWith("click:") Then
+            AllControls(dialog).OfType(Of Button)().First(Function(c) c.Name = reply.Substring(6)).PerformClick()
+        ElseIf reply = "close" Then
+            dialog.Close()
         ElseIf reply.StartsWith("folder:") Then
             Dim tree As TreeView = AllControls(dialog).OfType(Of TreeView)().First()
             tree.SelectedNode = FindNode(tree.Nodes, reply.Substring(7))
