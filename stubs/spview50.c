@@ -549,8 +549,34 @@ int SP_GetCommsString(char *dst)
     return 1;
 }
 
-int SP_EnumIPs(int options, char *dst) { (void)options; copy_out(dst, ""); return 0; }
-int SP_EnumFilter(int options, char *dst, const char *filter) { (void)options; (void)filter; copy_out(dst, ""); return 0; }
+/* The Bluetooth dynos in reach, from SPVIEW50_DYNOS: entries "name...description-address"
+ * separated by "|"; each is given with a "|" after it. */
+int SP_EnumIPs(int options, char *dst)
+{
+    char list[1024];
+    (void)options;
+    snprintf(list, sizeof list, "%s|", setting("SPVIEW50_DYNOS", ""));
+    copy_out(dst, strcmp(list, "|") ? list : "");
+    return 1;
+}
+
+/* The serial ports, from SPVIEW50_PORTS: "COMn=device name" entries separated by ";"; given as
+ * "COMn;" each, only those whose device name holds the filter when one is given. */
+int SP_EnumFilter(int options, char *dst, const char *filter)
+{
+    char ports[1024], list[1024] = "", *entry, *save = NULL;
+    (void)options;
+    snprintf(ports, sizeof ports, "%s", setting("SPVIEW50_PORTS", ""));
+    for (entry = strtok_r(ports, ";", &save); entry; entry = strtok_r(NULL, ";", &save)) {
+        char *device = strchr(entry, '=');
+        if (device) *device++ = 0;
+        if (filter && *filter && (device == NULL || strstr(device, filter) == NULL)) continue;
+        strncat(list, entry, sizeof list - strlen(list) - 2);
+        strcat(list, ";");
+    }
+    copy_out(dst, list);
+    return 1;
+}
 
 float SP_GetChValue(short key, short *raw)
 {
