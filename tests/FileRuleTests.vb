@@ -8,9 +8,7 @@ Module FileRuleTests
     Sub CsvRoundTripKeepsFieldsAndSamples()
         Dim f As frmMain = StartProgram()
         Press(f, Keys.F2)
-        Answer("OK")
-        Press(f, Keys.Control Or Keys.F5)
-        Dim csv As String = test._filename
+        Dim csv As String = Synthetic(f)
         f.txtObservaciones.Text = "dijo ""vale""; luego" & vbCrLf & "otra" & vbCr & "y" & vbLf & "fin"
         f.txtLugar.Text = "C/ Mayor; 3"
         Dim rpm As Single() = Enumerable.Range(0, 900).Select(Function(i) SPVIEW50.SP_GetDataMatrix(0, i, CD.RPM)).ToArray()
@@ -56,8 +54,7 @@ Module FileRuleTests
         Dim f As frmMain = StartProgram()
         Check(test.CheckChanges() And Shown.Count = 0, "no test: nothing to ask")
         Press(f, Keys.F2)
-        Answer("OK")
-        Press(f, Keys.Control Or Keys.F5)
+        Synthetic(f)
         Check(test.CheckChanges() And Shown.Count = 1, "saved test: nothing to ask")
         config._create_zip_files = 1
         Answer("Cancel")

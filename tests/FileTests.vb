@@ -5,12 +5,6 @@ Imports System.IO
 ''' report number and exit, each through the main window as a person uses it.
 ''' </summary>
 Module FileTests
-    Private Function Synthetic(ByVal f As frmMain) As String
-        Answer("OK")
-        Press(f, Keys.Control Or Keys.F5)
-        Return test._filename
-    End Function
-
     Private Function Samples(ByVal csv As String) As String()()
         Dim lines As String() = File.ReadAllLines(csv)
         Return lines.Skip(Array.IndexOf(lines, "t;Vel;Power;Accel;") + 1).Select(Function(l) l.Split(";"c)).ToArray()

@@ -23,8 +23,7 @@ Module ReportTests
     Sub ReportPageAndPreview()
         Dim f As frmMain = StartProgram()
         Press(f, Keys.F2)
-        Answer("OK")
-        Press(f, Keys.Control Or Keys.F5)
+        Synthetic(f)
         f.picFoto1.Image = Image.FromFile(Photo("magenta.jpg", Color.Magenta))
         test.CreatePreview(test.RemoveExt(test._filename))
         Using page As New Bitmap((test.RemoveExt(test._filename) & "_preview.png").Replace("\", "/"))
@@ -81,9 +80,7 @@ Module ReportTests
         Check(f.cmbModelo.Items.Cast(Of String)().SequenceEqual({"Ninebot ES2", "Ninebot Max G30"}), "typed brand, any case")
         f.cmbMarca.SelectedIndex = 0
         f.cmbModelo.SelectedIndex = 1
-        Answer("OK")
-        Press(f, Keys.Control Or Keys.F5)
-        Dim lines As String() = File.ReadAllLines(test._filename)
+        Dim lines As String() = File.ReadAllLines(Synthetic(f))
         Check(lines.Contains("Marca=;Xiaomi") And lines.Contains("Modelo=;M365 Pro"), "in the test's CSV")
     End Sub
 
@@ -94,9 +91,8 @@ Module ReportTests
         Environment.SetEnvironmentVariable("PATH", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "camera") & ":" & Environment.GetEnvironmentVariable("PATH"))
         Dim f As frmMain = StartProgram()
         Press(f, Keys.F2)
-        Answer("OK", "OK")
-        Press(f, Keys.Control Or Keys.F5)
-        Dim name As String = test.RemoveExt(test._filename)
+        Dim name As String = test.RemoveExt(Synthetic(f))
+        Answer("OK")
         File.Copy(Photo("blue.jpg", Color.Blue), name & ".jpg")
         test.LoadFotos()
         f.btnCamara.PerformClick()

@@ -34,6 +34,15 @@ Module Runner
     End Sub
 
     ''' <summary>
+    ''' A synthetic test (Ctrl+F5), saved; its file.
+    ''' </summary>
+    Public Function Synthetic(ByVal f As frmMain) As String
+        Answer("OK")
+        Press(f, Keys.Control Or Keys.F5)
+        Return test._filename
+    End Function
+
+    ''' <summary>
     ''' Lets the program run (timers, dialogs) until the condition holds, for at most the seconds given.
     ''' </summary>
     Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal seconds As Double, ByVal what As String)
