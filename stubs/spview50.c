@@ -77,10 +77,11 @@ static channel_t *get_ch(test_t *t, int key, int create)
 static void copy_out(char *dst, const char *src)
 {
     /* dst is the caller's buffer: it is filled up to its own length, never beyond */
-    size_t n, i;
+    size_t n, m, i;
     if (dst == NULL) return;
     n = strlen(dst);
-    for (i = 0; i < n; i++) dst[i] = (i < strlen(src)) ? src[i] : ' ';
+    m = strlen(src);
+    for (i = 0; i < n; i++) dst[i] = (i < m) ? src[i] : ' ';
 }
 
 static int grow(channel_t *c, int pos)
