@@ -6,27 +6,33 @@
  * environment variable into the camera roll folder (the program's camera_path setting,
  * else ~/Pictures/Camera Roll), then waits until it is closed.
  */
+#include <glob.h>
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
 #include <time.h>
 #include <unistd.h>
 
-/* The program's camera_path setting, as Mono keeps it in its registry. */
+/* The program's camera_path setting, as Mono keeps it in its registry (the program's own key,
+ * the one folder of VB settings that holds a camera_path). */
 static void camera_path(char *dst, size_t n)
 {
-    char file[1024], buf[8192], *p, *q;
-    size_t len;
+    char pattern[1024], buf[8192], *p = NULL, *q;
+    size_t len, i;
     FILE *f;
+    glob_t found;
     const char *home = getenv("HOME") ? getenv("HOME") : ".";
     snprintf(dst, n, "%s/Pictures/Camera Roll", home);
-    snprintf(file, sizeof file, "%s/.mono/registry/CurrentUser/software/vb and vba program settings/sd_lite/main/values.xml", home);
-    f = fopen(file, "r");
-    if (f == NULL) return;
-    len = fread(buf, 1, sizeof buf - 1, f);
-    buf[len] = 0;
-    fclose(f);
-    p = strstr(buf, "name=\"camera_path\"");
+    snprintf(pattern, sizeof pattern, "%s/.mono/registry/CurrentUser/software/vb and vba program settings/*/main/values.xml", home);
+    if (glob(pattern, 0, NULL, &found) != 0) return;
+    for (i = 0; i < found.gl_pathc && p == NULL; i++) {
+        if ((f = fopen(found.gl_pathv[i], "r")) == NULL) continue;
+        len = fread(buf, 1, sizeof buf - 1, f);
+        buf[len] = 0;
+        fclose(f);
+        p = strstr(buf, "name=\"camera_path\"");
+    }
+    globfree(&found);
     if (p == NULL || (p = strchr(p, '>')) == NULL || (q = strstr(p, "</value>")) == NULL || q == p + 1) return;
     snprintf(dst, n, "%.*s", (int)(q - p - 1), p + 1);
     for (p = dst; *p; p++)
