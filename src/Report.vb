@@ -138,7 +138,7 @@ Module Report
     Private Sub PrintCertificados(ByVal gr As Drawing.Graphics, ByVal x As Long, ByVal y As Long, ByVal fnt As Drawing.Font, ByVal fntb As Drawing.Font)
         Dim lx As Integer = 150
 
-        gr.DrawString(config.msg(32), fntb, Drawing.Brushes.Black, x, currentY)
+        gr.DrawString(config.msg(29), fntb, Drawing.Brushes.Black, x, currentY)
         gr.DrawString(My.Forms.frmMain.txtNumSerieDyno.Text, fnt, Drawing.Brushes.Black, x + lx, y)
         y = y + incy
 

@@ -319,12 +319,12 @@ Module test
 
     Public Sub NuevoEnsayo()
         ClearOffTimer()
-        _max_speed = 0
-        _max_power = 0
-        _missing_frames = 0
         ' Pending changes are asked about before the tests and the form are cleared; cancelling
         ' stops here.
         If CheckChanges() = False Then Exit Sub
+        _max_speed = 0
+        _max_power = 0
+        _missing_frames = 0
         SetChanged(False)
         ' A timeout of 0 on the RPM channel sends the connect command with config.MAC.
         Dim tout As Long = SPVIEW50.SP_GetChTimeout(CD.RPM)
@@ -411,7 +411,7 @@ Module test
             size -= 1
         End While
         If size > 50 Then
-            SPVIEW50.SP_SetTestSize(test, size) 'ajustar fin del ensayo sin cabeceo
+            SPVIEW50.SP_SetTestSize(test, size + 1) 'ajustar fin del ensayo sin cabeceo
             frmMain.picGraphs.Refresh()
         End If
     End Sub

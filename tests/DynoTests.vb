@@ -73,6 +73,7 @@ Module DynoTests
         WaitFor(Function() Status() = 2, 15, "the run to stop by itself")
         Check(Shown(0) = "Missing Frames: 3" And test._missing_frames = 3, "lost frames filled")
         Check(test._result_bool And f.txtLegend.Text.Contains(config.msg(20)) And f.txtLegend.ForeColor = Color.Blue, "24.5 km/h passes: " & f.txtLegend.Text)
+        Check(Format(test._max_speed, "0.00") = Format(1300 * config.diameter * 0.000188496F, "0.00"), "the top speed the run holds: " & test._max_speed)
         Dim csv As String = test._filename
         Check(File.ReadAllLines(csv).Contains("Result=;1") And File.ReadAllLines(csv).Contains("Missing_Frames=;3"), "autosaved")
         Check(GetSetting(config.app_name, "log", "number_of_tests", "") = "1", "counted")

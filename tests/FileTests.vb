@@ -74,9 +74,11 @@ Module FileTests
         Synthetic(f)
         f.txtDni.Text = "X2"
         Raise(f, "txtDni_Validated")
+        Dim speed As String = Format(test._max_speed, "0.0"), power As String = Format(test._max_power, "0")
         Answer("Yes", "OK")
         f.mnNuevo.PerformClick()
         Check(SPVIEW50.SP_GetTestCount() = 0 And Header(csv, "ID") = "X2", "Yes saves first")
+        Check(Header(csv, "Max_speed") = speed And Header(csv, "Max_power") = power And speed <> "0.0", "with the test's maxima: " & Header(csv, "Max_speed") & " " & Header(csv, "Max_power"))
         Synthetic(f)
         Press(f, Keys.Control Or Keys.N)
         Check(SPVIEW50.SP_GetTestCount() = 0 And Not f.txtLegend.Visible And f.txtFecha.Text <> "", "Ctrl+N clears the form")
