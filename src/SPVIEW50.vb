@@ -934,7 +934,7 @@ Module SPVIEW50
         MAX_KEY = 253
     End Enum
 
-    Public Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMiliseconds As Long)
+    Public Declare Sub Sleep Lib "kernel32" Alias "Sleep" (ByVal dwMiliseconds As Integer)
 
     Public Declare Function SP_Init Lib "SPVIEW50.dll" (ByVal hWnd As Integer) As Integer
     Public Declare Function SP_AddTest Lib "SPVIEW50.dll" (ByVal length As Integer) As Integer

@@ -5,10 +5,9 @@
 #include <stdint.h>
 #include <time.h>
 
-void Sleep(int64_t ms)
+void Sleep(uint32_t ms)
 {
     struct timespec ts;
-    if (ms < 0) return;
     ts.tv_sec = ms / 1000;
     ts.tv_nsec = (ms % 1000) * 1000000L;
     nanosleep(&ts, NULL);
