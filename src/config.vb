@@ -701,16 +701,16 @@ Module config
             If Not key Is Nothing Then
                 Dim folder As String = ""
                 'Intenta leer con WindosMobile Device Center
-                folder = key.GetValue("{AB5FB87B-7CE2-4F83-915D-550846C9537B}").ToString
+                folder = key.GetValue("{AB5FB87B-7CE2-4F83-915D-550846C9537B}", "").ToString
                 If folder <> "" Then
                     ' Values under User Shell Folders may contain environment variables such as
                     ' %USERPROFILE%.
                     ruta_album_camara = System.Environment.ExpandEnvironmentVariables(folder)
                     If Not System.IO.Directory.Exists(ruta_album_camara) Then ruta_album_camara = ""
                 End If
-                If ruta_album_camara = "" Then
+                If Not System.IO.Directory.Exists(ruta_album_camara) Then
                     'Intenta leer con Windows 7 Phone
-                    folder = key.GetValue("{767E6811-49CB-4273-87C2-20F355E1085B}").ToString()
+                    folder = key.GetValue("{767E6811-49CB-4273-87C2-20F355E1085B}", "").ToString()
                     If folder <> "" Then
                         ruta_album_camara = System.Environment.ExpandEnvironmentVariables(folder)
                         If Not System.IO.Directory.Exists(ruta_album_camara) Then ruta_album_camara = ""

@@ -85,6 +85,16 @@ Module ReportTests
     End Sub
 
     <Test>
+    Sub CameraRollFromShellFolders()
+        Dim roll As String = Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Fotos")).FullName
+        Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
+            key.SetValue("{767E6811-49CB-4273-87C2-20F355E1085B}", roll)
+        End Using
+        StartProgram()
+        Check(config.ruta_album_camara = roll And GetSetting(config.app_name, "main", "camera_path", "") = roll, "the second shell folder when the first is not set: " & config.ruta_album_camara)
+    End Sub
+
+    <Test>
     Sub CameraPhotoGoesToFirstEmptyBox()
         Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyPictures), "Camera Roll"))
         Environment.SetEnvironmentVariable("CAMERA_PHOTO", Photo("camara.jpg", Color.Yellow))
