@@ -161,6 +161,7 @@ Public Class frmMain
 
     If Not CheckChanges() Then
       e.Cancel = True
+      Exit Sub
     End If
 
     Call DeleteTempFiles(_filename)

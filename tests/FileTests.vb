@@ -200,6 +200,7 @@ Module FileTests
         Answer("Cancel")
         f.mnSalir.PerformClick()
         Check(f.Visible And SPVIEW50.SP_GetTestCount() = 1, "Cancel keeps the program open")
+        Check(SPVIEW50.SP_PortGetStatus() = 2 And config.con_status <> config.COM_STAT.NORETRY, "and the link with the dyno")
         Check(GetSetting(config.app_name, "main", "idioma", "") = "English", "settings saved")
         Answer("No")
         Press(f, Keys.Escape)
