@@ -65,9 +65,10 @@ Module FileTests
         Dim csv As String = Synthetic(f)
         f.txtDni.Text = "X1"
         Raise(f, "txtDni_Validated")
+        Dim top As Single = test._max_speed
         Answer("Cancel")
         Press(f, Keys.F2)
-        Check(Shown.Last().Contains("Test_000001.csv") And SPVIEW50.SP_GetTestCount() = 1 And f.txtDni.Text = "X1", "Cancel keeps the test")
+        Check(Shown.Last().Contains("Test_000001.csv") And SPVIEW50.SP_GetTestCount() = 1 And f.txtDni.Text = "X1" And test._max_speed = top And top > 0, "Cancel keeps the test and its maxima")
         Answer("No")
         f.cmdNew.PerformClick()
         Check(SPVIEW50.SP_GetTestCount() = 0 And f.txtDni.Text = "" And Header(csv, "ID") = "", "No drops the changes")
