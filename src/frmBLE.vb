@@ -2,6 +2,8 @@ Imports System.Management
 
 Public Class frmBLE
 
+    Private watcher As ManagementEventWatcher
+
     Private Sub frmBLE_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The flag tells other code this window is open, and FormClosing clears it.
         config.frmBLE_visible = True
@@ -45,6 +47,9 @@ Public Class frmBLE
 
     Private Sub frmBLE_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         config.frmBLE_visible = False
+        ' The watcher goes with the window; Load starts a new one when it opens again.
+        watcher.Stop()
+        watcher.Dispose()
     End Sub
 
     Private Sub UpdateFrames()
@@ -200,7 +205,7 @@ Public Class frmBLE
     End Sub
 
     Private Sub SuscribirEventoCOM()
-        Dim watcher = New ManagementEventWatcher()
+        watcher = New ManagementEventWatcher()
         ' EventType 2 is device arrival and 3 is removal, so the COM list refreshes on both plug
         ' and unplug.
         Dim query = New WqlEventQuery("SELECT * FROM Win32_DeviceChangeEvent WHERE EventType = 2 or EventType =3")

@@ -18,6 +18,8 @@ Namespace Global.System.Management
     Public Delegate Sub EventArrivedEventHandler(ByVal sender As Object, ByVal e As EventArrivedEventArgs)
 
     Public Class ManagementEventWatcher
+        Inherits ComponentModel.Component
+
         Public Property Query As WqlEventQuery
         Public Event EventArrived As EventArrivedEventHandler
         Private devices As IO.FileSystemWatcher
@@ -27,6 +29,10 @@ Namespace Global.System.Management
             AddHandler devices.Created, AddressOf DeviceChanged
             AddHandler devices.Deleted, AddressOf DeviceChanged
             devices.EnableRaisingEvents = True
+        End Sub
+
+        Public Sub [Stop]()
+            devices.Dispose()
         End Sub
 
         Private Sub DeviceChanged(ByVal sender As Object, ByVal e As IO.FileSystemEventArgs)

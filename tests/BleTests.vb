@@ -99,6 +99,13 @@ Module BleTests
         End Try
         Environment.SetEnvironmentVariable("SPVIEW50_PORTS", "COM3=\Device\Silabser0")
         WaitFor(Function() Items(b.cmbCOM.Items) = "COM3", 5, "the port gone")
+        ' The watch on /dev is an inotify watch of this process.
+        Dim watches As Func(Of Integer) = Function() Directory.GetFiles("/proc/self/fdinfo").Where(AddressOf File.Exists).Sum(Function(fd) File.ReadLines(fd).Count(Function(l) l.StartsWith("inotify wd:")))
+        Dim open As Integer = watches()
+        Press(b, Keys.Escape)
+        Check(open > 0 And watches() = open - 1, "closing the window stops its watch: " & open & " -> " & watches())
+        Press(f, Keys.Control Or Keys.F1)
+        Check(watches() = open, "opened again, it watches again")
     End Sub
 
     <Test>
