@@ -47,6 +47,8 @@ Module comms
         Dim filter As String
         filter = IIf(config._filter_silabs <> 0, "\Sil", "")
         SP_EnumFilter(1000, desc, filter)
+        ' The named pseudo-ports that the caller asks for follow the COM ports.
+        desc = desc & IIf(enable_FTDI, ";(FTDI)", "") & IIf(enable_simul, ";(Simulation)", "")
         ' The list is rebuilt only when the enumerated description changes or the combo is empty,
         ' so an unchanged port list keeps the user's selection.
         If cmb.Items.Count = 0 Then last_desc = ""
@@ -57,7 +59,7 @@ Module comms
                 Dim comm_txt As String
                 Dim com As Short
                 comm_txt = config.parse(desc, ";")
-                com = Val(VB.Mid(comm_txt, 4))
+                com = GetCOM(comm_txt)
                 ' Entries with no positive port number are skipped.
                 If com > 0 Then
                     cmb.Items.Add(comm_txt)

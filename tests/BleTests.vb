@@ -122,6 +122,8 @@ Module BleTests
         config._filter_silabs = 1
         comms.LoadCOMcombo(cmb, 12)
         Check(Items(cmb.Items) = "COM3|COM12" And cmb.Text = "COM12", "SiLabs filter")
+        comms.LoadCOMcombo(cmb, 1000, False, True, True)
+        Check(Items(cmb.Items) = "COM3|COM12|(FTDI)|(Simulation)" And cmb.Text = "(Simulation)", "FTDI and simulation when asked for")
     End Sub
 
     <Test>
