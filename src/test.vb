@@ -675,6 +675,8 @@ Module test
     Public Function LoadTest(ByVal filename As String) As Boolean
         If config._create_zip_files <> 0 Then ExpandZIP(filename)
         NuevoEnsayo()
+        ' A test still there is the one whose save question was cancelled: it stays as it is.
+        If SPVIEW50.SP_GetTestCount() > 0 Then Return False
         AddTest() 'si se inserta una marca de fin de curso este es el tamaño del ensayo
         Dim tm As Long = -1
         Dim v, pw, en As Single

@@ -94,6 +94,12 @@ Module FileTests
         Dim csv As String = Synthetic(f)
         Dim speed As Single = test._max_speed
         MakeTurnedJpeg(test.RemoveExt(csv) & ".jpg", 40, 20)
+        f.txtDni.Text = "X4"
+        Raise(f, "txtDni_Validated")
+        Answer("file:" & csv, "Cancel")
+        f.mnAbrir.PerformClick()
+        Check(f.txtDni.Text = "X4" And SPVIEW50.SP_GetTestCount() = 1 And test.changed, "Cancel to the save question keeps the unsaved test")
+        Answer("No")
         Press(f, Keys.F2)
         Check(f.cmbMarca.Text = "" And Not f.txtLegend.Visible, "cleared before opening")
         Answer("file:" & csv)
