@@ -606,9 +606,9 @@ Module test
         Dim old_file As String = _filename
         If ShowSaveDialog() = False Then Exit Sub
 
-        ' Names are compared without folder and ignoring case; photos are copied to the new name
-        ' before the old files are deleted below.
-        If LCase(GetOnlyName(old_file)) <> LCase(GetOnlyName(_filename)) Then
+        ' Paths are compared with folder ("/" as "\") and ignoring case; photos are copied to the
+        ' new name or folder before the old files are deleted below.
+        If LCase(Replace(old_file, "/", "\")) <> LCase(Replace(_filename, "/", "\")) Then
             For c As Integer = 1 To 4
                 Dim oldfoto As String = RemoveExt(old_file) & IIf(c > 1, "_" & c, "") & ".jpg"
 

@@ -135,6 +135,11 @@ Module FileTests
         Check(Not File.Exists(old) And Not File.Exists(test.RemoveExt(old) & "_3.jpg") And File.Exists(test.RemoveExt(old) & ".zip"), "old files removed, old zip kept")
         Dim listing As String = Run("7z", "l " & Path.Combine(dir, "Prueba.zip"))
         Check(listing.Contains("Prueba.csv") And listing.Contains("Prueba_3.jpg") And listing.Contains("Prueba.csv_preview.png"), "zip holds the test: " & listing)
+        Dim other As String = Directory.CreateDirectory(Path.Combine(dir, "otra")).FullName
+        Answer("file:" & Path.Combine(other, "Prueba.csv"), "OK")
+        f.msGuardar.PerformClick()
+        listing = Run("7z", "l " & Path.Combine(other, "Prueba.zip"))
+        Check(listing.Contains("Prueba_3.jpg"), "the same name in another folder takes the photo along: " & listing)
     End Sub
 
     <Test>
