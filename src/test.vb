@@ -801,7 +801,9 @@ Module test
 
                         Dest.Position = 0
                         Try
-                            Dim img As Image = Image.FromStream(Dest)
+                            ' An image reads its stream for as long as it lives: it gets one of
+                            ' its own, which End Using does not close.
+                            Dim img As Image = Image.FromStream(New MemoryStream(Dest.ToArray()))
                             ' Rotar automáticamente la imagen según la etiqueta EXIF
                             CheckImageRotation(basename, img)
                             pic.Image = img
