@@ -1062,7 +1062,8 @@ Module test
         last_inhbt = 0
         val = 0
         lastval = 0
-        For k As Short = 0 To Length - 1
+        Dim k As Short = 0
+        While k < Length
             val = SPVIEW50.SP_GetDataMatrix(test, k, CD.RPM)
             last_inhbt = SPVIEW50.SP_GetDataMatrix(test, k, CD.custom15)
             If k > 1 Then
@@ -1073,7 +1074,15 @@ Module test
                 If t > 1 Then
                     total_time += t - 1
                     ' Missing RPM values are spread linearly between the last good sample and this
-                    ' one; a step from 900 to 1000 over t = 4 gives increments of 25.
+                    ' one; a step from 900 to 1000 over t = 4 gives increments of 25. This sample
+                    ' and the ones after it move t - 1 places on to make room for them.
+                    For j As Long = Length - 1 To k Step -1
+                        For Each ch As CD In {CD.RPM, CD.power, CD.accel, CD.custom15}
+                            SPVIEW50.SP_SetDataMatrix(test, j + t - 1, ch, SPVIEW50.SP_GetDataMatrix(test, j, ch))
+                        Next
+                    Next
+                    Length += t - 1
+                    SPVIEW50.SP_SetTestSize(test, Length)
                     Dim interval As Single = (val - lastval) / t
                     While t > 1
                         lastval += interval
@@ -1087,7 +1096,8 @@ Module test
             End If
             lastval = val
             val_inhbt = last_inhbt
-        Next
+            k += 1
+        End While
         If total_time = 0 Then Exit Function
         Dim rpm_value As Single = 0.4 'sensor_pulse   'valor de incremento propuesto detectado
         Dim sincro, sinc_diff As Long
@@ -1095,7 +1105,7 @@ Module test
         sincro = 0 'variable de sincronismo...
         ' The first and last 30 samples are left alone, and reads reach k + 30, so the loop has to
         ' stay 30 short of the end.
-        For k As Short = 30 To Length - 30 'esto se supone que el ruido eléctrico de no afecta a los primeros 30 datos...
+        For k = 30 To Length - 30 'esto se supone que el ruido eléctrico de no afecta a los primeros 30 datos...
             sinc_diff = SPVIEW50.SP_GetDataMatrix(test, k + 10, CD.custom15)
             If sinc_diff = 0 Then
                 sincro = k + 30 * 2

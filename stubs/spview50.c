@@ -338,7 +338,7 @@ static void set_status(float v)
 static void record(void)
 {
     test_t *t = test_count ? tests[0] : NULL;
-    int status = (int)rec_ctrl[RC_STATUS], pos, n;
+    int status = (int)rec_ctrl[RC_STATUS], pos;
     if (t == NULL) return;
     if (status == WM_START && rec_ctrl[RC_AUTOSTART] != 0) {
         int idx = (int)rec_ctrl[RC_START_CHAN];
@@ -348,16 +348,13 @@ static void record(void)
         t->info[TD_COUNT] = 0;
     }
     if (status != WM_START_PAUSE && status != WM_RECORD) return;
+    /* Each frame that arrives is the next sample; lost frames leave a gap in the frame
+     * counter (custom15), which the program's RepairTest fills. */
     pos = (int)t->info[TD_COUNT];
-    /* A frame that follows lost ones is repeated in their places, so that samples stay
-     * SAMPLE_TIME apart. */
-    n = pos > 0 ? (frame - (int)SP_GetDataMatrix(0, pos - 1, CD_CUSTOM15) + 256) % 256 : 1;
-    for (n = n < 1 ? 1 : n; n > 0; n--, pos++) {
-        SP_SetDataMatrix(0, pos, CD_RPM, live[CD_RPM]);
-        SP_SetDataMatrix(0, pos, CD_POWER, live[CD_POWER]);
-        SP_SetDataMatrix(0, pos, CD_ACCEL, live[CD_ACCEL]);
-        SP_SetDataMatrix(0, pos, CD_CUSTOM15, (float)frame);
-    }
+    SP_SetDataMatrix(0, pos, CD_RPM, live[CD_RPM]);
+    SP_SetDataMatrix(0, pos, CD_POWER, live[CD_POWER]);
+    SP_SetDataMatrix(0, pos, CD_ACCEL, live[CD_ACCEL]);
+    SP_SetDataMatrix(0, pos++, CD_CUSTOM15, (float)frame);
     t->info[TD_COUNT] = pos;
     if (pos > t->size) t->size = pos;
 }

@@ -45,6 +45,7 @@ Module FileRuleTests
         Check(Repaired({0, 1, 2, 3, 4, 5, 6}) = 0, "no frame lost")
         Check(Repaired({0, 1, 2, 3, 4, 5, 8}) = 2, "two frames lost")
         Check(Math.Abs(SPVIEW50.SP_GetDataMatrix(0, 6, CD.RPM) - 533.333) < 0.01 And SPVIEW50.SP_GetDataMatrix(0, 6, CD.custom15) = 0, "filled on a straight line and marked")
+        Check(SPVIEW50.SP_GetTestSize(0) = 9 And SPVIEW50.SP_GetDataMatrix(0, 8, CD.RPM) = 600 And SPVIEW50.SP_GetDataMatrix(0, 8, CD.custom15) = 8, "the frame after the gap kept, two places on")
         Check(Repaired({250, 251, 252, 253, 254, 255, 1}) = 1, "the counter wraps at 256")
         Check(Math.Abs(SPVIEW50.SP_GetDataMatrix(0, 6, CD.RPM) - 550) < 0.01, "wrapped gap filled")
     End Sub
