@@ -132,6 +132,8 @@ Module Report
         If My.Forms.frmMain.picFoto2.Image IsNot Nothing Then
             has_more_pages = True
         End If
+        fnt.Dispose()
+        fntb.Dispose()
 
     End Sub
 
@@ -194,6 +196,7 @@ Module Report
         h = (logo.Height * w) / logo.Width
         ' Drawn at y 0, while currentY began at ox, so ox of space stays below the logo.
         gr.DrawImage(logo, ox, 0, w, h)
+        logo.Dispose()
         logo = Nothing
         currentY = currentY + h
     End Sub

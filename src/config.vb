@@ -553,7 +553,7 @@ Module config
                 End If
                 .picConnection.Image = .im.Images(ss & IIf(chT <> 0, "blue", "on"))
                 s = IIf(chT <> 0, msg(23), msg(25))
-                .ToolTip1.SetToolTip(.picConnection, msg(23))
+                .ToolTip1.SetToolTip(.picConnection, s)
             Else
                 .picConnection.Image = .im.Images(ss & "err")
                 s = msg(24)

@@ -289,11 +289,14 @@ Public Class frmBLE
 
     Private Sub mnLipo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnLipo.Click
         config._bat_type = config.BAT_TYPE.LIPO
+        mnLipo.Checked = True
+        mnNiMh.Checked = False
     End Sub
 
     Private Sub mnNiMh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnNiMh.Click
         config._bat_type = config.BAT_TYPE.NIMH
-
+        mnLipo.Checked = False
+        mnNiMh.Checked = True
     End Sub
 
     Private Sub mnPotencia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnPotencia.Click

@@ -129,7 +129,15 @@ doError:
     End Sub
 
     Private Sub ppv_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ppv.KeyPress
-        Teclas(Asc(e.KeyChar))
+        ' KeyChar is a character, not a key code: "+", "-" and Escape stand for their keys.
+        Select Case e.KeyChar
+            Case "+"c
+                Teclas(Keys.Add)
+            Case "-"c
+                Teclas(Keys.Subtract)
+            Case ChrW(27)
+                Teclas(Keys.Escape)
+        End Select
     End Sub
 	
     Private Sub Teclas(ByVal keycode As Integer)

@@ -324,7 +324,7 @@ Public Class frmMain
   Private Sub mnCatala_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnCatala.Click
     Call UntickLanguages()
     idioma = "Catala"
-    mnValencia.Checked = True
+    mnCatala.Checked = True
     ReloadLanguage()
   End Sub
 
@@ -338,7 +338,7 @@ Public Class frmMain
   Private Sub mnGalego_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnGalego.Click
     Call UntickLanguages()
     idioma = "Galego"
-    mnCastellano.Checked = True
+    mnGalego.Checked = True
     ReloadLanguage()
   End Sub
 
@@ -772,6 +772,8 @@ Public Class frmMain
   End Sub
 
   Private Sub ShowCamera()
+    ' As in SetFoto: with no test file there is nowhere to put a photo.
+    If _filename = "" Then Exit Sub
 
     Dim proc As Process = Process.Start("explorer.exe", "microsoft.windows.camera:")
     Dim i As Integer
@@ -801,8 +803,9 @@ Public Class frmMain
 
     System.Threading.Thread.Sleep(500)
 
+    Dim watcher As IO.FileSystemWatcher = Nothing
     If IO.Directory.Exists(ruta_album_camara) Then
-      Dim watcher As New IO.FileSystemWatcher(ruta_album_camara)
+      watcher = New IO.FileSystemWatcher(ruta_album_camara)
       watcher.Filter = "*.jpg"
       watcher.EnableRaisingEvents = True
 
@@ -814,6 +817,8 @@ Public Class frmMain
     Do
       System.Threading.Thread.Sleep(500)
     Loop While Process.GetProcessesByName("WindowsCamera").Length > 0
+    ' Each call watches for its own photo only.
+    If watcher IsNot Nothing Then watcher.Dispose()
     System.Threading.Thread.Sleep(500)
     If _phototaken <> "" Then
       CopyFoto(_phototaken, i)

@@ -846,15 +846,16 @@ Module test
                 Case 4
                     ' Espejo vertical (sin rotación adicional)
                     Console.WriteLine("Orientación: Espejo vertical")
+                    img.RotateFlip(RotateFlipType.RotateNoneFlipY)
                 Case 5
                     ' Espejo diagonal
-                    img.RotateFlip(RotateFlipType.Rotate180FlipX)
+                    img.RotateFlip(RotateFlipType.Rotate90FlipX)
                 Case 6
                     ' Rotado 90 grados en sentido horario
                     img.RotateFlip(RotateFlipType.Rotate90FlipNone)
                 Case 7
                     ' Espejo diagonal y rotado 90 grados
-                    img.RotateFlip(RotateFlipType.Rotate90FlipX)
+                    img.RotateFlip(RotateFlipType.Rotate270FlipX)
                 Case 8
                     ' Rotado 270 grados en sentido horario
                     img.RotateFlip(RotateFlipType.Rotate270FlipNone)
