@@ -675,6 +675,7 @@ Public Class frmMain
       myClose()
     End If
 
+    Dim shown As Image = picFoto.Image
     picFoto.Image = Nothing
 
     ' The slot is cleared before this check, so clicking a slot with no test open still empties
@@ -689,7 +690,11 @@ Public Class frmMain
     On Error Resume Next
     Dim dr As DialogResult = ofd.ShowDialog()
 
-    If dr <> DialogResult.OK Then Exit Sub
+    ' A cancelled dialog leaves the slot with the photo it had.
+    If dr <> DialogResult.OK Then
+      picFoto.Image = shown
+      Exit Sub
+    End If
     If ofd.FileName = "" Then Exit Sub
     On Error GoTo 0
 
