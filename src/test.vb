@@ -1104,13 +1104,13 @@ Module test
         Dim sincro, sinc_diff As Long
 
         sincro = 0 'variable de sincronismo...
-        ' The first and last 30 samples are left alone, and reads reach k + 30, so the loop has to
-        ' stay 30 short of the end.
+        ' The first and last 30 samples are left alone, and reads reach k + 30 after k steps on, so
+        ' the loops have to stay 30 and 31 short of the end.
         For k = 30 To Length - 30 'esto se supone que el ruido eléctrico de no afecta a los primeros 30 datos...
             sinc_diff = SPVIEW50.SP_GetDataMatrix(test, k + 10, CD.custom15)
             If sinc_diff = 0 Then
                 sincro = k + 30 * 2
-                While k < sincro And k < Length - 30
+                While k < sincro And k < Length - 31
                     lastval = SPVIEW50.SP_GetDataMatrix(test, k - 10, CD.RPM)
                     val = SPVIEW50.SP_GetDataMatrix(test, k + 10, CD.RPM)
                     ' Acceleration is rebuilt from the RPM change across 20 samples (k - 10 to k +
