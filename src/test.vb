@@ -406,7 +406,7 @@ Module test
     ''' </summary>
     Private Sub CutEndOfTest(ByVal test As Short)
         Dim size As Long
-        size = SPVIEW50.SP_GetTestInfo(0, TD.size, "")
+        size = SPVIEW50.SP_GetTestInfo(0, TD.size, "") - 1 ' the last sample's index
         While size > 50 And SPVIEW50.SP_GetDataMatrix(test, size, CD.power) <= 0
             size -= 1
         End While
