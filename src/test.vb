@@ -189,7 +189,7 @@ Module test
                 inc = inc * 0.9998
             End If
             SPVIEW50.SP_SetDataMatrix(0, i, CD.RPM, vv)
-            SPVIEW50.SP_SetDataMatrix(0, i, CD.accel, v / (i * 4 / 1000))
+            SPVIEW50.SP_SetDataMatrix(0, i, CD.accel, IIf(i > 0, v / (i * 4 / 1000), 0))
             vv = vv * inc
         Next
 
