@@ -1,7 +1,7 @@
 Public Class frmMain
 #Region "Variables"
   'Variables relacionadas con las medidas en tiempo real (velocidad, caballos, revoluciones y batería)
-  Private vel As Single = sp_GetChValue(48, 0) * diameter * 0.000188496F
+  Private vel As Single = sp_GetChValue(48, 0) * diameter * RPM_TO_KMH_CT
   Private rpm As Single = sp_GetChValue(53, 0)
   Private hp As Single = sp_GetChValue(50, 0)
   Private bat As Single = sp_GetChValue(74, 0)
@@ -110,7 +110,7 @@ Public Class frmMain
         sp_HPcalculate(0, 1)
         Call CanalesVisibles(0)
         sp_SetMode(DEF_MODE)
-        sp_SetTestInfo(0, TD.TPK, diameter * 0.000188496F, "")
+        sp_SetTestInfo(0, TD.TPK, diameter * RPM_TO_KMH_CT, "")
         Call picGraphs.Refresh()
         Call UpdateMaxs()
       End If
@@ -558,7 +558,7 @@ Public Class frmMain
     rpm = sp_GetChValue(48, 0)
     ' Speed is derived from rpm and diameter rather than read directly. For example, rpm 1000 with
     ' diameter 200 gives 1000 * 200 * 0.000188496 = 37.70.
-    vel = rpm * diameter * 0.000188496F
+    vel = rpm * diameter * RPM_TO_KMH_CT
     hp = sp_GetChValue(50, 0)
     bat = sp_GetChValue(74, 0)
 

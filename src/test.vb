@@ -45,7 +45,7 @@ Module test
             SPVIEW50.SP_SetCh(-1, CD.RPM, CI.color, RGB(255, 0, 0))
             SPVIEW50.SP_SetCh(-1, CD.RPM, CI.minzv, 25)
             SPVIEW50.SP_SetCh(-1, CD.RPM, CI.group, 2)
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.graph_scale, config.diameter * 0.000188496F)
+            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.graph_scale, config.diameter * config.RPM_TO_KMH_CT)
             SPVIEW50.SP_SetChName(-1, CD.RPM, config.msg(7) & " (" & "Km/h" & ")")
             SPVIEW50.SP_SetViewOpt(0, CF.skip_bp, 2, "")
         Else
@@ -67,7 +67,7 @@ Module test
         SPVIEW50.SP_SetViewOpt(0, CF.Md_ch_amp, 1, "") 'amplitud de la reduccion de la velocidad en la zona sin datos
 
         SPVIEW50.SP_SetMode(DEF_MODE)
-        SPVIEW50.SP_SetTestInfo(-1, TD.pulse_dist, config.diameter * 0.000188496F, "")
+        SPVIEW50.SP_SetTestInfo(-1, TD.pulse_dist, config.diameter * config.RPM_TO_KMH_CT, "")
         'clear all data from all tests
         Dim c As Short
         For c = 0 To 255
@@ -157,8 +157,8 @@ Module test
         SPVIEW50.SP_AddCh(0, CD.RPM, config.msg(7) & " (" & unit_speed & ")", -1)
         SPVIEW50.SP_AddCh(0, CD.power, config.msg(5) & " (" & "W" & ")", -1)
         SPVIEW50.SP_SetCh(0, CD.RPM, CI.minzv, 4000)
-        If config.moi = 0 Then SPVIEW50.SP_SetCh(0, CD.RPM, CI.graph_scale, config.diameter * 0.000188496F)
-        SPVIEW50.SP_SetTestInfo(0, TD.pulse_dist, config.diameter * 0.000188496F, "") 'mm/pulso
+        If config.moi = 0 Then SPVIEW50.SP_SetCh(0, CD.RPM, CI.graph_scale, config.diameter * config.RPM_TO_KMH_CT)
+        SPVIEW50.SP_SetTestInfo(0, TD.pulse_dist, config.diameter * config.RPM_TO_KMH_CT, "") 'mm/pulso
         SPVIEW50.SP_SetTestInfo(0, TD.moi, config.moi, "") 'inercia  (kgm2)
         SPVIEW50.SP_SetTestInfo(0, TD.PPR, config.PPR, "")
         SPVIEW50.SP_SetCh(0, CD.accel, CI.filter, 15) 'supresion de muestras en blanco
@@ -196,11 +196,11 @@ Module test
         SPVIEW50.SP_SetTestInfo(0, TD.count, size, "")   'tamaño a visualizar
         SPVIEW50.SP_SetCh(0, CD.RPM, CI.pos, size)
         SPVIEW50.SP_SetCh(0, CD.RPM, CI.graph_offset, 0)
-        SPVIEW50.SP_SetCh(0, CD.RPM, CI.graph_scale, config.diameter * 0.000188496F)
+        SPVIEW50.SP_SetCh(0, CD.RPM, CI.graph_scale, config.diameter * config.RPM_TO_KMH_CT)
         SPVIEW50.SP_SetCh(0, CD.accel, CI.pos, size)
         SPVIEW50.SP_SetCh(0, CD.power, CI.pos, size)
         SPVIEW50.SP_HPcalculate(0, 1)    'calculo de la potencia con el true!
-        SPVIEW50.SP_SetTestInfo(0, TD.pulse_dist, config.diameter * 0.000188496F, "")
+        SPVIEW50.SP_SetTestInfo(0, TD.pulse_dist, config.diameter * config.RPM_TO_KMH_CT, "")
         CanalesVisibles(0)
         SPVIEW50.SP_SetViewOpt(0, CF.bkg_img, 0, "2") 'tipo de representacion del dibujo de fondo (imagen/color/blanco)
         UpdateMaxs()
@@ -225,7 +225,7 @@ Module test
             _result_txt = ""
         Else
             Dim test As Integer = 0
-            _max_speed = SPVIEW50.SP_GetCh(test, CD.RPM, CI.peak, "") * config.diameter * 0.000188496F
+            _max_speed = SPVIEW50.SP_GetCh(test, CD.RPM, CI.peak, "") * config.diameter * config.RPM_TO_KMH_CT
             ' Only this dyno type uses the filtered top speed; the others keep the raw peak.
             If config._dyno_type = config.DYNO_TYPE.SPEED Then ' solo para zonas sin sensor de velocidad, el resto usa _read_rpm()
                 _max_speed = calcular_velocidad_maxima_estable(test)
@@ -536,7 +536,7 @@ Module test
             If config._show_missing_frames Then MsgBox("Missing Frames: " & _missing_frames, MsgBoxStyle.Information)
         End If
         'report speed check (speed property must be set correctly)
-        velocidad_maxima_leida = SPVIEW50.SP_GetCh(test, CD.RPM, CI.peak, "") * config.diameter * 0.000188496F
+        velocidad_maxima_leida = SPVIEW50.SP_GetCh(test, CD.RPM, CI.peak, "") * config.diameter * config.RPM_TO_KMH_CT
         If config._dyno_type = config.DYNO_TYPE.SPEED Then ' solo para zonas sin sensor de velocidad, el resto usa _read_rpm()
             velocidad_maxima_leida = calcular_velocidad_maxima_estable(test)
         End If
@@ -572,7 +572,7 @@ Module test
             ' The RPM channel times diameter times 0.000188496 gives the speed shown in
             ' unit_speed; RPM 1000 with diameter 500 gives 94.2. LoadTest divides by the same
             ' factor, so saved speeds load back as RPM.
-            Dim valor As Single = SPVIEW50.SP_GetDataMatrixF(test, i, CD.RPM) * config.diameter * 0.000188496F
+            Dim valor As Single = SPVIEW50.SP_GetDataMatrixF(test, i, CD.RPM) * config.diameter * config.RPM_TO_KMH_CT
             If i = 0 Then maximo = valor : actual = valor
             If valor > maximo Then
                 'comprueba si el nuevo valor es estable para distinguir la velocidad real del deslizamiento
@@ -591,7 +591,7 @@ Module test
         Next
         ' Writes the result back as the RPM peak, so later CI.peak reads on this test return the
         ' filtered value in RPM units.
-        SPVIEW50.SP_SetCh(test, CD.RPM, CI.peak, maximo / (config.diameter * 0.000188496F))
+        SPVIEW50.SP_SetCh(test, CD.RPM, CI.peak, maximo / (config.diameter * config.RPM_TO_KMH_CT))
         SPVIEW50.SP_Refresh()
         frmMain.picGraphs.Refresh()
         Return maximo
@@ -755,7 +755,7 @@ Module test
                 config.parse(txt, ";") 'skip t
                 ' Columns come in the order SaveTest writes them: t, speed, power, accel. t is
                 ' skipped and speed is turned back into RPM.
-                Dim vel As Single = config.ValC(config.parse(txt, ";")) / config.diameter / 0.000188496F
+                Dim vel As Single = config.ValC(config.parse(txt, ";")) / config.diameter / config.RPM_TO_KMH_CT
                 Dim fuerza As Single = config.ValC(config.parse(txt, ";"))
                 pw = config.ValC(config.parse(txt, ";"))
                 SPVIEW50.SP_SetDataMatrix(0, tm, CD.RPM, vel)
@@ -977,7 +977,7 @@ Module test
         For k As Short = 0 To tm_size - 1
             accel = SPVIEW50.SP_GetDataMatrix(0, k, CD.accel)
             rpm = SPVIEW50.SP_GetDataMatrix(0, k, CD.RPM)
-            vel = rpm * config.diameter * 0.000188496F
+            vel = rpm * config.diameter * config.RPM_TO_KMH_CT
             pw = SPVIEW50.SP_GetDataMatrix(0, k, CD.power)
             v = SPVIEW50.SP_GetDataMatrix(0, k, CD.custom15) 'reason-> repeated samples
             Print(1, tm & ";" & vel & ";" & pw & ";" & accel & ";" & vbCrLf)
