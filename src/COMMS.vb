@@ -35,9 +35,9 @@ Module comms
         ' gives 0.
         _COM = Val(VB.Mid(comm_txt, 4))
         ' The named pseudo-ports override that number: Bluetooth 1003, simulation 1000, FTDI 1002.
-        If LCase(comm_txt) = "(bluetooth)" Then _COM = 1003
-        If LCase(comm_txt) = "(simulation)" Then _COM = 1000
-        If LCase(comm_txt) = "(ftdi)" Then _COM = 1002
+        If LCase(comm_txt) = "(bluetooth)" Then _COM = COMM_BLE_DIRECT
+        If LCase(comm_txt) = "(simulation)" Then _COM = COMM_SIMULATION
+        If LCase(comm_txt) = "(ftdi)" Then _COM = COMM_FTDI_DIRECT
         GetCOM = _COM
     End Function
 
@@ -132,16 +132,16 @@ Module comms
         If SP_PortGetStatus() = 0 Then con_status = COM_STAT.DISC
         ' Only Bluetooth and ports below 256 reconnect automatically, so simulation (1000) and
         ' FTDI (1002) do not.
-        If con_status <= 0 And (port = 1003 Or port < 256) Then
+        If con_status <= 0 And (port = COMM_BLE_DIRECT Or port < 256) Then
             myConnect()
         End If
     End Sub
     Public Sub myConnect()
         ' Port 0 falls back to Bluetooth.
-        If port = 0 Then port = 1003
+        If port = 0 Then port = COMM_BLE_DIRECT
         Dim c As frmMain = frmMain
         UpdateConStatus()
-        If port <= 1003 Then
+        If port <= COMM_BLE_DIRECT Then
             c.lblConectando.Visible = True
             c.lblConectando.Refresh()
             UpdatefrmBLE()            'update_ble_form
@@ -153,7 +153,7 @@ Module comms
         con_status = SP_PortOpen(port)   'conect
         ' On these ports the link goes through AT commands, with a 100 ms pause before connecting
         ' to MAC.
-        If port < 1003 Then
+        If port < COMM_BLE_DIRECT Then
             SP_PortOutput("AT")
             Sleep(100)
             SP_PortOutput("AT+CON" & MAC)
@@ -186,7 +186,7 @@ Module comms
         DD_Set_Value(0, 0, 0)
         DD_Set_Value(1, 0, 0)
 
-        If port <> 1003 Then
+        If port <> COMM_BLE_DIRECT Then
             SP_PortOutput("AT")
             Sleep(100)
             If comms.disable_hm10 Then

@@ -484,8 +484,8 @@ Module config
 
         ' Port 1003 is the Bluetooth link, as the "bt_" icon prefix below shows. With Bluetooth or
         ' disable_hm10 set and an off timeout of 0, the link is closed instead of opened.
-        If ((port = 1003) Or disable_hm10) AndAlso (test.GetOffTimeout = 0) Then
-            If ((port = 1003) Or disable_hm10) Then comms.myClose()
+        If ((port = COMM_BLE_DIRECT) Or disable_hm10) AndAlso (test.GetOffTimeout = 0) Then
+            If ((port = COMM_BLE_DIRECT) Or disable_hm10) Then comms.myClose()
             con_status = COM_STAT.DISC
             UpdateConStatus()
         Else
@@ -498,7 +498,7 @@ Module config
                 End Try
             End If
             If SP_PortSetMode(-1) = 0 Then 'ping device
-                If (test.GetOffTimeout And (port < 1003)) Then
+                If (test.GetOffTimeout And (port < COMM_BLE_DIRECT)) Then
                     SP_PortOutput("AT")
                     SP_PortSetMode(1) 'bluetooth mode
                     Sleep(100)
@@ -543,7 +543,7 @@ Module config
             End If
 
             chT = SP_GetChTimeout(SP_CI_RawPos10)
-            ss = IIf(port = 1003, "bt_", "usb_")
+            ss = IIf(port = COMM_BLE_DIRECT, "bt_", "usb_")
             If con_status > 0 Then
                 ' A non-zero channel timeout is taken as data arriving, which promotes the state
                 ' to DATA and picks the "blue" icon.

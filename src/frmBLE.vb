@@ -22,9 +22,9 @@ Public Class frmBLE
         ' Port codes are 1002 for the USB cable and 1003 for internal Bluetooth. Any other value
         ' is the COM number of the USB-BLE adapter.
         Select Case config.port
-            Case 1002
+            Case COMM_FTDI_DIRECT
                 optFTDI.Checked = True
-            Case 1003
+            Case COMM_BLE_DIRECT
                 optDirectBT.Checked = True
             Case Else
                 optUSB_BLE.Checked = True
@@ -55,11 +55,11 @@ Public Class frmBLE
     Private Sub UpdateFrames()
         ' With the cable (1002) no device is picked from the list, so the list, OK button and
         ' last-connection frame stay disabled.
-        lstBLE.Enabled = (config.port <> 1002)
+        lstBLE.Enabled = (config.port <> COMM_FTDI_DIRECT)
         btnOK.Enabled = lstBLE.Enabled
         fraConection.Enabled = lstBLE.Enabled
 
-        If config.port = 1002 Then
+        If config.port = COMM_FTDI_DIRECT Then
             ' not valid
         Else
             UpdateWindowsBLElist()
@@ -137,7 +137,7 @@ Public Class frmBLE
         Temp_MAC = lstBLE.Text
 
         ' BLE 
-        If config.port <= 1003 Then
+        If config.port <= COMM_BLE_DIRECT Then
             SN = config.parse(Temp_MAC, vbTab)
             If Temp_MAC <> "" Then
                 ' The MAC is kept without colons and in upper case, e.g. "aa:bb:cc" becomes
@@ -151,7 +151,7 @@ Public Class frmBLE
 
 
         ' SiLabs
-        If config.port < 1003 Then
+        If config.port < COMM_BLE_DIRECT Then
             ' The 100 ms pause keeps the plain "AT" apart from the AT+CAN connect command that
             ' follows.
             SP_PortOutput("AT")
@@ -173,7 +173,7 @@ Public Class frmBLE
     End Sub
 
     Private Sub btnFTDIconnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        config.port = 1002
+        config.port = COMM_FTDI_DIRECT
         conect_com()
         ' tmrClose has a 1000 ms interval, so the form closes about a second after connecting.
         tmrClose.Enabled = True
@@ -197,7 +197,7 @@ Public Class frmBLE
         SaveSetting(config.app_name, "main", "MAC", config.MAC)
         myConnect()
         ' si es BLE y el status es mayor o igual a 0 (que sera 1) ponerlo a 1 siempre
-        If config.port = 1003 AndAlso config.con_status >= 0 Then config.con_status = config.COM_STAT.CONN
+        If config.port = COMM_BLE_DIRECT AndAlso config.con_status >= 0 Then config.con_status = config.COM_STAT.CONN
         ' For internal Bluetooth (1003), any non-negative result from SP_PortOpen has just been
         ' forced to CONN before the status is shown.
         config.UpdateConStatus()
@@ -229,20 +229,20 @@ Public Class frmBLE
     End Sub
 
     Private Sub optOFF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optOFF.Click
-        If config.port < 1003 Then
+        If config.port < COMM_BLE_DIRECT Then
             SP_PortOutput("AT")
             Sleep(100)
 
         End If
         myClose()
-        config.port = 1002
+        config.port = COMM_FTDI_DIRECT
         UpdateFrames()
         txtNumSerieDyno.Text = ""
         config.UpdateConStatus()
     End Sub
 
     Private Sub optFTDI_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optFTDI.Click
-        config.port = 1002
+        config.port = COMM_FTDI_DIRECT
         UpdateFrames()
         config.UpdateConStatus()
         conect_com()
@@ -261,7 +261,7 @@ Public Class frmBLE
     End Sub
 
     Private Sub optDirectBT_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optDirectBT.Click
-        config.port = 1003
+        config.port = COMM_BLE_DIRECT
         lblPleaseSelectBT.Visible = True
         UpdateFrames()
         myClose()

@@ -40,7 +40,7 @@ Public Class frmMain
     Call SetupGauges()
 
     ' Port 1003 is not opened at load.
-    If port = 1003 Then
+    If port = COMM_BLE_DIRECT Then
     Else
       TryOpen()
     End If
@@ -222,7 +222,7 @@ Public Class frmMain
 
 
   Private Sub Imprimir()
-    If port = 1003 And close_often Then
+    If port = COMM_BLE_DIRECT And close_often Then
       myClose()
     End If
 
@@ -378,7 +378,7 @@ Public Class frmMain
 #Region "Ficheros"
   Private Sub OpenFile()
 
-    If port = 1003 And close_often Then
+    If port = COMM_BLE_DIRECT And close_often Then
       myClose()
     End If
 
@@ -473,7 +473,7 @@ Public Class frmMain
           Call UpdateConStatus()
         End If
       Else
-        If port <> 1002 Then myClose()
+        If port <> COMM_FTDI_DIRECT Then myClose()
       End If
     End If
 #End Region
@@ -671,7 +671,7 @@ Public Class frmMain
 
   Public Sub SetFoto(ByVal picFoto As PictureBox, ByVal num_foto As Integer)
 
-    If port = 1003 And close_often Then
+    If port = COMM_BLE_DIRECT And close_often Then
       myClose()
     End If
 

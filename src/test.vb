@@ -78,7 +78,7 @@ Module test
         SPVIEW50.SP_SetViewOpt(0, CF.bkg_img, 0, "2") 'tipo de representacion del dibujo de fondo: imagen=0, color=1(area de medicion, mode==2 o limites en mode==3)
         CanalesVisibles(-1)
 
-        If config.port = 1003 And config.close_often Then comms.myClose() 'close port when using this com mode
+        If config.port = COMM_BLE_DIRECT And config.close_often Then comms.myClose() 'close port when using this com mode
         frmMain.lblDynoName.Text = config.dyno_profile_name
         frmMain.lblDynoName.Visible = True
     End Sub
@@ -547,7 +547,7 @@ Module test
         UpdateMaxs()
         config.Datalog_do()
         SPVIEW50.SP_Refresh()
-        If config.port = 1003 And config.close_often Then comms.myClose() 'close port when using this com mode
+        If config.port = COMM_BLE_DIRECT And config.close_often Then comms.myClose() 'close port when using this com mode
 
         size = SPVIEW50.SP_GetTestInfo(test, TD.PID_not_responding_times, "")
         If size > 0 Then MsgBox(Replace(config.msg(30), vbCrLf, " (" & size & ")" & vbCrLf), MsgBoxStyle.Exclamation)
@@ -602,7 +602,7 @@ Module test
     End Sub
 
     Public Sub SaveFileAs()
-        If config.port = 1003 And config.close_often Then comms.myClose() 'close port when using this com mode
+        If config.port = COMM_BLE_DIRECT And config.close_often Then comms.myClose() 'close port when using this com mode
         Dim old_file As String = _filename
         If ShowSaveDialog() = False Then Exit Sub
 
@@ -1008,7 +1008,7 @@ Module test
     ''' </summary>
     Public Function GetOffTimeout() As Integer
         GetOffTimeout = 1 ' OK
-        If config.port <> 1002 Then
+        If config.port <> COMM_FTDI_DIRECT Then
             GetOffTimeout = (DateAndTime.Timer < _offtimer)
         End If
     End Function
