@@ -46,7 +46,7 @@ Module comms
         Dim desc As String = Space(MAX_DATA)
         Dim filter As String
         filter = IIf(config._filter_silabs <> 0, "\Sil", "")
-        SP_EnumFilter(1000, desc, filter)
+        SP_EnumFilter(IP_INF.COM, desc, filter)
         ' The named pseudo-ports that the caller asks for follow the COM ports.
         desc = desc & IIf(enable_FTDI, ";(FTDI)", "") & IIf(enable_simul, ";(Simulation)", "")
         ' The list is rebuilt only when the enumerated description changes or the combo is empty,

@@ -84,7 +84,7 @@ Public Class frmBLE
         Dim sp As String
         Dim com As String
         Dim st As String
-        SP_EnumIPs(3000, entrada)
+        SP_EnumIPs(IP_INF.BLE, entrada)
 
         ' refresh connections
         lstBLE.Items.Clear()
