@@ -1,13 +1,13 @@
 Public Class frmMain
 #Region "Variables"
   'Variables relacionadas con las medidas en tiempo real (velocidad, caballos, revoluciones y batería)
-  Private vel As Single = sp_GetChValue(48, 0) * diameter * RPM_TO_KMH_CT
-  Private rpm As Single = sp_GetChValue(53, 0)
-  Private hp As Single = sp_GetChValue(50, 0)
-  Private bat As Single = sp_GetChValue(74, 0)
+  Private vel As Single = sp_GetChValue(CH.ROLLER_M, 0) * diameter * RPM_TO_KMH_CT
+  Private rpm As Single = sp_GetChValue(CH.CALC_RPM, 0)
+  Private hp As Single = sp_GetChValue(CH.POWER, 0)
+  Private bat As Single = sp_GetChValue(CH.ANA1, 0)
   Private bat_filt As Single
   Private filt_cont As Integer
-  Private echo As Long = sp_GetChTimeout(48)
+  Private echo As Long = sp_GetChTimeout(CH.ROLLER_M)
 
   Private cambios As Boolean
 
@@ -117,7 +117,7 @@ Public Class frmMain
       If e.KeyCode = Keys.Escape Then
         ' Escape aborts a running test or a visible prompt; it only closes the form when neither
         ' is active.
-        If fraMessage.Visible Or sp_GetRecCtrl(1) Then 'aborta
+        If fraMessage.Visible Or sp_GetRecCtrl(CTRL.running) Then 'aborta
           Call StopTest()
         Else
           Call Me.Close()
@@ -434,8 +434,8 @@ Public Class frmMain
     Static t As Single = 0
 
 #Region "ReiniciaContador_OA_MAS_DATAS"
-    Nsec = sp_GetRecCtrl(13)
-    If Nsec >= 5 Then ClearOffTimer()
+    Nsec = sp_GetRecCtrl(RC.status)
+    If Nsec >= WM.START Then ClearOffTimer()
 #End Region
 
 #Region "Traza_cada_segundo"
@@ -446,8 +446,8 @@ Public Class frmMain
       If GetOffTimeout() Then
         ' With the off timeout active and a test past stage 2, 82 is sent each second; a send
         ' failure marks the link disconnected.
-        If Nsec > 2 Then
-          If sp_PortOutput(82) < 0 Then 'Reactiva el motor
+        If Nsec > WM.GAUGES Then
+          If sp_PortOutput(CMD.RUN) < 0 Then 'Reactiva el motor
             con_status = COM_STAT.DISC
             Call UpdateConStatus()
           End If
@@ -463,7 +463,7 @@ Public Class frmMain
 #Region "Cancel Test due to timeout"
     ' At stage 2 or earlier, an active off timeout sends a single space; otherwise the port is
     ' closed unless port is 1002.
-    If Nsec <= 2 Then
+    If Nsec <= WM.GAUGES Then
       If GetOffTimeout() Then
         Dim outpuString As String = " "
         'End an ongoing test by sending a blank
@@ -495,23 +495,24 @@ Public Class frmMain
 
 
 #Region "comença"
-    If Nsec = 8 Then
-      ' Setting counter 13 to 9 pushes Nsec past 8, so this start block runs only once per test.
-      sp_SetRecCtrl(1, 1) 'Test is on
-      sp_SetRecCtrl(13, 9)
+    If Nsec = WM.START_PAUSE Then
+      ' Setting the status to RECORD pushes Nsec past START_PAUSE, so this start block runs only
+      ' once per test.
+      sp_SetRecCtrl(CTRL.running, 1) 'Test is on
+      sp_SetRecCtrl(RC.status, WM.RECORD)
       Call ShowMessage(msg(13), False)
     End If
 #End Region
 
 #Region "pujant"
-    If Nsec > 8 And vel >= 80 Then
+    If Nsec > WM.START_PAUSE And vel >= 80 Then
       Call ShowMessage(msg(26), False)
     End If
 #End Region
 
 #Region "acaba"
-    ' A counter value of 11 ends the test through the same path as the on-screen stop button.
-    If Nsec = 11 Then
+    ' The END_NOW status ends the test through the same path as the on-screen stop button.
+    If Nsec = WM.END_NOW Then
       Call EndOfTest(0, False)
     End If
 
@@ -519,19 +520,19 @@ Public Class frmMain
 
 #Region "En_marxa"
 
-    If sp_GetRecCtrl(1) Then
+    If sp_GetRecCtrl(CTRL.running) Then
 
 #Region "Comprova_si_l'escala_es_mes_gran_que_un_limit_donat"
       Dim loop_cnt As Integer = 0
       Dim Elapsed As Long
       Dim Escala As Integer
 
-      Elapsed = sp_GetTestInfo(loop_cnt, 64, "")
+      Elapsed = sp_GetTestInfo(loop_cnt, TD.count, "")
       ' Integer assignment rounds the Long division, so Elapsed 300 gives scale 20. The scale is
       ' only set when it is strictly between 12 and 50, which is roughly Elapsed 188 to 742.
       Escala = Elapsed / 15
-      If Escala > 12 And Escala < 50 Then
-        sp_SetTestInfo(cnt, 30, Escala, "")
+      If Escala > MIN_LPF And Escala < HIGH_LPF Then
+        sp_SetTestInfo(cnt, TD.LPfilter, Escala, "")
       End If
 #End Region
 
@@ -555,15 +556,15 @@ Public Class frmMain
   Private Sub GetRealTimeValues()
 
     'aixo recupera els valors "en temps real"
-    rpm = sp_GetChValue(48, 0)
+    rpm = sp_GetChValue(CH.ROLLER_M, 0)
     ' Speed is derived from rpm and diameter rather than read directly. For example, rpm 1000 with
     ' diameter 200 gives 1000 * 200 * 0.000188496 = 37.70.
     vel = rpm * diameter * RPM_TO_KMH_CT
-    hp = sp_GetChValue(50, 0)
-    bat = sp_GetChValue(74, 0)
+    hp = sp_GetChValue(CH.POWER, 0)
+    bat = sp_GetChValue(CH.ANA1, 0)
 
     'aixo reb el "tiempo" desde que lees el último dato de velocidad
-    echo = sp_GetChTimeout(48)
+    echo = sp_GetChTimeout(CH.ROLLER_M)
 
     ' With no fresh speed data the filter is reset, so a reconnect starts again from raw readings.
     If echo = 0 Then
@@ -601,7 +602,7 @@ Public Class frmMain
     ' The colour property is only sent when the colour actually changes between red and blue,
     ' instead of on every tick.
     If Gcolor <> last_gcolor Then
-      GAUGE_DLL.DD_Set_Prop(0, 9, Gcolor)
+      GAUGE_DLL.DD_Set_Prop(0, GaugeProp.GP_COLOR3, Gcolor)
       last_gcolor = Gcolor
     End If
 

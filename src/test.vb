@@ -142,7 +142,7 @@ Module test
         SPVIEW50.SP_SetRecCtrl(RC.auto_range, 1) '0=normal range (only limit at end of circular buffer), 1=range expands automatically
         SPVIEW50.SP_SetRecCtrl(RC.stop_type, 0) 'stop detection, 0=disabled, 1=to stop, 2=to stop and cut off end of size
         ' StartTest and ShowMessage treat any status below 5 as not recording.
-        SPVIEW50.SP_SetRecCtrl(RC.status, 5) 'start recording
+        SPVIEW50.SP_SetRecCtrl(RC.status, WM.START) 'start recording
     End Sub
 
     ''' <summary>
@@ -470,7 +470,7 @@ Module test
     Public Sub StartTest()
         ' A press while not recording clears old tests and starts a new one; a press while
         ' recording goes to the manual stop below.
-        If SPVIEW50.SP_GetRecCtrl(RC.status) < 5 Then 'not recording
+        If SPVIEW50.SP_GetRecCtrl(RC.status) < WM.START Then 'not recording
             If CheckChanges() = False Then Exit Sub
             RemoveAllTests()
         End If
@@ -483,7 +483,7 @@ Module test
         CheckDefaults()
         _dyno_serial_number = frmMain.txtNumSerieDyno.Text
         ClearOffTimer()
-        If SPVIEW50.SP_GetRecCtrl(RC.status) < 5 Then
+        If SPVIEW50.SP_GetRecCtrl(RC.status) < WM.START Then
             frmMain.cmdStop.Enabled = True
             RemoveAllTests()
             If SPVIEW50.SP_GetTestCount() = 0 Then
@@ -505,7 +505,7 @@ Module test
             SPVIEW50.SP_SetRecCtrl(RC.manual_condition, 1) 'manual record stop
             ' Status 9 with manual_condition 1 asks the recorder to stop; EndOfTest clears
             ' manual_condition again.
-            SPVIEW50.SP_SetRecCtrl(RC.status, 9)
+            SPVIEW50.SP_SetRecCtrl(RC.status, WM.RECORD)
             ShowMessage(config.msg(13))
         End If
     End Sub
@@ -522,7 +522,7 @@ Module test
         size = SPVIEW50.SP_GetTestInfo(0, TD.count, "")
         SPVIEW50.SP_SetTestSize(test, size)
         SPVIEW50.SP_SetRecCtrl(RC.manual_condition, 0)
-        SPVIEW50.SP_SetRecCtrl(RC.status, 2)
+        SPVIEW50.SP_SetRecCtrl(RC.status, WM.GAUGES)
         frmMain.cmdNew.Enabled = True
         frmMain.cmdStart.Enabled = True
         frmMain.cmdStop.Enabled = False
@@ -1015,7 +1015,7 @@ Module test
 
     Public Sub ShowMessage(ByVal txt As String, Optional ByVal err As Boolean = False)
         ' Error messages are red; otherwise the shade shows whether recording is active.
-        Dim col As Color = IIf(SPVIEW50.SP_GetRecCtrl(RC.status) < 5, Color.LimeGreen, Color.Lime)
+        Dim col As Color = IIf(SPVIEW50.SP_GetRecCtrl(RC.status) < WM.START, Color.LimeGreen, Color.Lime)
         With frmMain
             .lblMessage.BackColor = IIf(err, Color.Red, col)
             .fraMessage.Visible = True
