@@ -167,7 +167,7 @@ Module Report
 
         x = (PrinterWidth - w) / 2
         Dim pic As PictureBox = Nothing
-        For i = 2 To 4
+        For i = 2 To MAX_FOTOS
             pic = My.Forms.frmMain.GetFoto(i)
             If pic.Image IsNot Nothing Then
 

@@ -505,7 +505,7 @@ Public Class frmMain
 #End Region
 
 #Region "pujant"
-    If Nsec > WM.START_PAUSE And vel >= 80 Then
+    If Nsec > WM.START_PAUSE And vel >= MAX_DYNO_SPEED Then
       Call ShowMessage(msg(26), False)
     End If
 #End Region
@@ -614,7 +614,7 @@ Public Class frmMain
     If mostrar_bat Then
       Dim bat_soc As Integer = GetSOC(bat_filt)
       lblBat.Text = CStr(bat_soc)
-      lblBat.ForeColor = IIf(bat_soc < 20, Color.Red, Color.PaleGreen)
+      lblBat.ForeColor = IIf(bat_soc < LOW_VOLTAGE_LEVEL, Color.Red, Color.PaleGreen)
       ToolTip1.SetToolTip(lblBat, Format(bat_filt, "0.00") & "V " & CStr(bat_soc) & "%")
     End If
 
@@ -786,11 +786,11 @@ Public Class frmMain
     Dim n As Integer
 
     ' i ends on the first empty photo slot, or 5 if all four are full.
-    For i = 1 To 4
+    For i = 1 To MAX_FOTOS
       If GetFoto(i).Image Is Nothing Then Exit For
     Next
 
-    If i > 4 Then
+    If i > MAX_FOTOS Then
       MessageBox.Show(msg(55), app_name, MessageBoxButtons.OK, MessageBoxIcon.Warning)
       Exit Sub
     End If

@@ -43,21 +43,21 @@ Module test
 
         If config.moi = 0 Then
             SPVIEW50.SP_SetCh(-1, CD.RPM, CI.color, RGB(255, 0, 0))
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.minzv, 25)
+            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.minzv, config.MIN_SPEED_GRD)
             SPVIEW50.SP_SetCh(-1, CD.RPM, CI.group, 2)
             SPVIEW50.SP_SetCh(-1, CD.RPM, CI.graph_scale, config.diameter * config.RPM_TO_KMH_CT)
             SPVIEW50.SP_SetChName(-1, CD.RPM, config.msg(7) & " (" & "Km/h" & ")")
             SPVIEW50.SP_SetViewOpt(0, CF.skip_bp, 2, "")
         Else
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.minzv, 4000)
+            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.minzv, config.MAX_ROLLER_GRD)
             SPVIEW50.SP_SetCh(-1, CD.RPM, CI.color, 20480)
             SPVIEW50.SP_SetChName(-1, CD.RPM, unit_speed)
             SPVIEW50.SP_SetCh(-1, CD.power, CI.color, 255)
-            SPVIEW50.SP_SetCh(-1, CD.power, CI.minzv, 250)
+            SPVIEW50.SP_SetCh(-1, CD.power, CI.minzv, config.MIN_POWER)
             SPVIEW50.SP_SetCh(-1, CD.power, CI.group, 2)
             SPVIEW50.SP_SetChName(-1, CD.power, config.msg(5) & " (" & "W" & ")")
             SPVIEW50.SP_SetCh(-1, CD.custom2, CI.color, 16711935)
-            SPVIEW50.SP_SetCh(-1, CD.custom2, CI.minzv, 250)
+            SPVIEW50.SP_SetCh(-1, CD.custom2, CI.minzv, config.MIN_POWER)
             SPVIEW50.SP_SetCh(-1, CD.custom2, CI.group, 2)
             SPVIEW50.SP_SetViewOpt(0, CF.skip_bp, 1, "")
         End If
@@ -89,7 +89,7 @@ Module test
         DD_Set_HWND(0, pic.Handle, ControlEnum.GT_GAUGE)
         pic.Visible = True
         pic.Left = 0
-        DD_Set_Prop(0, DialProp.DP_RANGE, 40)
+        DD_Set_Prop(0, DialProp.DP_RANGE, config.MAX_SPEED_GRD)
         DD_Set_Prop(0, DialProp.DP_STYLE, 1)
         DD_Set_Prop(0, DialProp.DP_BORDER, 1)
         pic = Nothing
@@ -98,7 +98,7 @@ Module test
             DD_Set_HWND(1, pic.Handle, ControlEnum.GT_GAUGE)
             pic.Visible = True
             pic.Left = 0
-            DD_Set_Prop(1, DialProp.DP_RANGE, 750)
+            DD_Set_Prop(1, DialProp.DP_RANGE, config.MAX_POT_GRD)
             DD_Set_Prop(1, DialProp.DP_STYLE, 1)
             DD_Set_Prop(1, DialProp.DP_BORDER, 1)
         Else
@@ -138,7 +138,7 @@ Module test
         'start/stop recording conditions
         SPVIEW50.SP_SetRecCtrl(RC.autostart, 2)  '0=disabled, 1=start with cursor 0, 2=start with any change
         SPVIEW50.SP_SetRecCtrl(RC.start_chan, 1) 'channel id to start recording (if start_condition>0)
-        SPVIEW50.SP_SetRecCtrl(RC.start_zv, 300) 'threshold
+        SPVIEW50.SP_SetRecCtrl(RC.start_zv, config.START_RPM) 'threshold
         SPVIEW50.SP_SetRecCtrl(RC.auto_range, 1) '0=normal range (only limit at end of circular buffer), 1=range expands automatically
         SPVIEW50.SP_SetRecCtrl(RC.stop_type, 0) 'stop detection, 0=disabled, 1=to stop, 2=to stop and cut off end of size
         ' StartTest and ShowMessage treat any status below 5 as not recording.
@@ -156,7 +156,7 @@ Module test
         SPVIEW50.SP_GetCh(0, CD.accel, CI.name, namer)
         SPVIEW50.SP_AddCh(0, CD.RPM, config.msg(7) & " (" & unit_speed & ")", -1)
         SPVIEW50.SP_AddCh(0, CD.power, config.msg(5) & " (" & "W" & ")", -1)
-        SPVIEW50.SP_SetCh(0, CD.RPM, CI.minzv, 4000)
+        SPVIEW50.SP_SetCh(0, CD.RPM, CI.minzv, config.MAX_ROLLER_GRD)
         If config.moi = 0 Then SPVIEW50.SP_SetCh(0, CD.RPM, CI.graph_scale, config.diameter * config.RPM_TO_KMH_CT)
         SPVIEW50.SP_SetTestInfo(0, TD.pulse_dist, config.diameter * config.RPM_TO_KMH_CT, "") 'mm/pulso
         SPVIEW50.SP_SetTestInfo(0, TD.moi, config.moi, "") 'inercia  (kgm2)
@@ -235,7 +235,7 @@ Module test
             _max_power = SPVIEW50.SP_GetCh(test, CD.power, CI.peak, "")
             Dim lab As String = config.msg(7) & ": " & Format(_max_speed, "0.0") & " " & unit_speed & vbCrLf & IIf(config.moi > 0, config.msg(5) & ": " & Format(_max_power, "0") & " W" & vbCrLf, "") & config.msg(19) & ": " & _result_txt
             ' Speeds above 80 add message 28 to the legend.
-            If _max_speed > 80 Then lab &= vbCrLf & config.msg(28)
+            If _max_speed > config.MAX_DYNO_SPEED Then lab &= vbCrLf & config.msg(28)
             With frmMain.txtLegend
                 .Text = lab
                 .ForeColor = IIf(_result_bool, Color.Blue, Color.Red)
@@ -338,7 +338,7 @@ Module test
         With frmMain
             .cargando = True
             HideMessage()
-            For c As Integer = 1 To 4
+            For c As Integer = 1 To config.MAX_FOTOS
                 .GetFoto(c).Image = Nothing
             Next
             .fraDatos.Enabled = True
@@ -442,7 +442,7 @@ Module test
             max = SPVIEW50.SP_GetDataMatrix(0, rpm_length - 1, CD.RPM)
             If rpm_end > max_RPM Then max_RPM = rpm_end
             'si la velocidad es inferio a un umbral
-            If max < (max_RPM + 100) Then
+            If max < (max_RPM + SAMPLE_INCS) Then
                 'primera ez
                 If t_out = 0 Then t_out = DateAndTime.Timer + STOP_TIMER_VAL
 
@@ -609,7 +609,7 @@ Module test
         ' Paths are compared with folder ("/" as "\") and ignoring case; photos are copied to the
         ' new name or folder before the old files are deleted below.
         If LCase(Replace(old_file, "/", "\")) <> LCase(Replace(_filename, "/", "\")) Then
-            For c As Integer = 1 To 4
+            For c As Integer = 1 To config.MAX_FOTOS
                 Dim oldfoto As String = RemoveExt(old_file) & IIf(c > 1, "_" & c, "") & ".jpg"
 
                 If Dir(oldfoto, FileAttribute.Normal) <> "" Then
@@ -785,7 +785,7 @@ Module test
         frmMain.picFoto1.Image = Nothing
         If _filename = "" Then Exit Sub
         Dim basename As String
-        For c As Integer = 1 To 4
+        For c As Integer = 1 To config.MAX_FOTOS
             ' Photo 1 is the report name with .jpg, and photos 2 to 4 add "_2" to "_4":
             ' Test_000012.jpg, Test_000012_2.jpg.
             basename = RemoveExt(_filename) & IIf(c > 1, "_" & c, "") & ".jpg"
