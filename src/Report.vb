@@ -119,12 +119,12 @@ Module Report
             w = PrinterWidth - ox * 2
             ' The chart fills the space down to 95% of the paper height.
             h = PrinterHeight * 0.95 - currentY
-            SPVIEW50.SP_SetViewOpt(1, 11, scale, "") 'no rellenemos ni rotamos para nada el gráfico
-            SPVIEW50.SP_SetViewOpt(1, 12, 18, "")
+            SPVIEW50.SP_SetViewOpt(VIEW.REPORT, VO.zoom, scale, "") 'no rellenemos ni rotamos para nada el gráfico
+            SPVIEW50.SP_SetViewOpt(VIEW.REPORT, VO.font_size, 18, "")
 
             ' GetHdc must be paired with ReleaseHdc before the Graphics is used again.
             Dim hdc As IntPtr = gr.GetHdc()
-            SPVIEW50.SP_Render(1, hdc.ToInt32, 0, ox * scale, currentY * scale, w * scale, h * scale, 0)
+            SPVIEW50.SP_Render(VIEW.REPORT, hdc.ToInt32, 0, ox * scale, currentY * scale, w * scale, h * scale, 0)
             gr.ReleaseHdc(hdc)
         End If
 

@@ -177,9 +177,9 @@ Module config
         Loop
         FileClose(1)
 
-        SP_SetTestInfo(-1, SP_TD_TercioL, diameter, "")
-        SP_SetTestInfo(-1, SP_TD_MomentInertia, moi, "")
-        SP_SetTestInfo(-1, SP_TD_PPR, PPR, "")
+        SP_SetTestInfo(TGRD, SP_TD_TercioL, diameter, "")
+        SP_SetTestInfo(TGRD, SP_TD_MomentInertia, moi, "")
+        SP_SetTestInfo(TGRD, SP_TD_PPR, PPR, "")
 
         SP_SetRecCtrl(SP_CI_PPR, PPR)
         SP_SetRecCtrl(SP_CI_rpm_FSC, 1)

@@ -45,7 +45,7 @@ Public Class frmMain
       TryOpen()
     End If
 
-    Call sp_HPcalculate(-1, -1)
+    Call sp_HPcalculate(TGRD, -1)
 
     LoadVehicles(cmbMarca)
 
@@ -594,7 +594,7 @@ Public Class frmMain
 
     Dim mostrar_bat As Boolean
 
-    Gcolor = IIf(vel > max_velocidad_permitida, &HFF, &HFF0000)
+    Gcolor = IIf(vel > max_velocidad_permitida, RED, BLUE)
 
     GAUGE_DLL.DD_Set_Value(0, vel, 0)
     GAUGE_DLL.DD_Set_Value(1, hp, 0)

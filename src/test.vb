@@ -38,45 +38,45 @@ Module test
         Else
             SPVIEW50.SP_SetXnameC(unit_speed)
         End If
-        SPVIEW50.SP_SetViewOpt(0, CF.bkg_color, 20480, "")
-        SPVIEW50.SP_SetViewOpt(0, CF.grid_color, 20480, "")
+        SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.bkg_color, DARK_GREEN, "")
+        SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.grid_color, DARK_GREEN, "")
 
         If config.moi = 0 Then
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.color, RGB(255, 0, 0))
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.minzv, config.MIN_SPEED_GRD)
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.group, 2)
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.graph_scale, config.diameter * config.RPM_TO_KMH_CT)
-            SPVIEW50.SP_SetChName(-1, CD.RPM, config.msg(7) & " (" & "Km/h" & ")")
-            SPVIEW50.SP_SetViewOpt(0, CF.skip_bp, 2, "")
+            SPVIEW50.SP_SetCh(TGRD, CD.RPM, CI.color, RGB(255, 0, 0))
+            SPVIEW50.SP_SetCh(TGRD, CD.RPM, CI.minzv, config.MIN_SPEED_GRD)
+            SPVIEW50.SP_SetCh(TGRD, CD.RPM, CI.group, 2)
+            SPVIEW50.SP_SetCh(TGRD, CD.RPM, CI.graph_scale, config.diameter * config.RPM_TO_KMH_CT)
+            SPVIEW50.SP_SetChName(TGRD, CD.RPM, config.msg(7) & " (" & "Km/h" & ")")
+            SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.skip_bp, 2, "")
         Else
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.minzv, config.MAX_ROLLER_GRD)
-            SPVIEW50.SP_SetCh(-1, CD.RPM, CI.color, 20480)
-            SPVIEW50.SP_SetChName(-1, CD.RPM, unit_speed)
-            SPVIEW50.SP_SetCh(-1, CD.power, CI.color, 255)
-            SPVIEW50.SP_SetCh(-1, CD.power, CI.minzv, config.MIN_POWER)
-            SPVIEW50.SP_SetCh(-1, CD.power, CI.group, 2)
-            SPVIEW50.SP_SetChName(-1, CD.power, config.msg(5) & " (" & "W" & ")")
-            SPVIEW50.SP_SetCh(-1, CD.custom2, CI.color, 16711935)
-            SPVIEW50.SP_SetCh(-1, CD.custom2, CI.minzv, config.MIN_POWER)
-            SPVIEW50.SP_SetCh(-1, CD.custom2, CI.group, 2)
-            SPVIEW50.SP_SetViewOpt(0, CF.skip_bp, 1, "")
+            SPVIEW50.SP_SetCh(TGRD, CD.RPM, CI.minzv, config.MAX_ROLLER_GRD)
+            SPVIEW50.SP_SetCh(TGRD, CD.RPM, CI.color, DARK_GREEN)
+            SPVIEW50.SP_SetChName(TGRD, CD.RPM, unit_speed)
+            SPVIEW50.SP_SetCh(TGRD, CD.power, CI.color, RED)
+            SPVIEW50.SP_SetCh(TGRD, CD.power, CI.minzv, config.MIN_POWER)
+            SPVIEW50.SP_SetCh(TGRD, CD.power, CI.group, 2)
+            SPVIEW50.SP_SetChName(TGRD, CD.power, config.msg(5) & " (" & "W" & ")")
+            SPVIEW50.SP_SetCh(TGRD, CD.custom2, CI.color, MAGENTA)
+            SPVIEW50.SP_SetCh(TGRD, CD.custom2, CI.minzv, config.MIN_POWER)
+            SPVIEW50.SP_SetCh(TGRD, CD.custom2, CI.group, 2)
+            SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.skip_bp, 1, "")
         End If
-        CanalesVisibles(-1)
+        CanalesVisibles(TGRD)
 
-        SPVIEW50.SP_SetViewOpt(0, CF.Md_bkg_color, CLng(&HFFFFFF), "") 'mid backgroud que al principio o al final del grafico que no toma datos
-        SPVIEW50.SP_SetViewOpt(0, CF.Md_ch_amp, 1, "") 'amplitud de la reduccion de la velocidad en la zona sin datos
+        SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.Md_bkg_color, WHITE, "") 'mid backgroud que al principio o al final del grafico que no toma datos
+        SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.Md_ch_amp, 1, "") 'amplitud de la reduccion de la velocidad en la zona sin datos
 
         SPVIEW50.SP_SetMode(DEF_MODE)
-        SPVIEW50.SP_SetTestInfo(-1, TD.pulse_dist, config.diameter * config.RPM_TO_KMH_CT, "")
+        SPVIEW50.SP_SetTestInfo(TGRD, TD.pulse_dist, config.diameter * config.RPM_TO_KMH_CT, "")
         'clear all data from all tests
         Dim c As Short
         For c = 0 To 255
             ' Removes every channel id except the five this program records or computes.
-            If c <> CD.accel And c <> CD.RPM And c <> CD.power And c <> CD.custom2 And c <> CD.EST_RPM Then SPVIEW50.SP_RemoveCh(-1, c)
+            If c <> CD.accel And c <> CD.RPM And c <> CD.power And c <> CD.custom2 And c <> CD.EST_RPM Then SPVIEW50.SP_RemoveCh(TGRD, c)
         Next
 
-        SPVIEW50.SP_SetViewOpt(0, CF.bkg_img, 0, "2") 'tipo de representacion del dibujo de fondo: imagen=0, color=1(area de medicion, mode==2 o limites en mode==3)
-        CanalesVisibles(-1)
+        SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.bkg_img, 0, "2") 'tipo de representacion del dibujo de fondo: imagen=0, color=1(area de medicion, mode==2 o limites en mode==3)
+        CanalesVisibles(TGRD)
 
         If config.port = COMM_BLE_DIRECT And config.close_often Then comms.myClose() 'close port when using this com mode
         frmMain.lblDynoName.Text = config.dyno_profile_name
@@ -127,9 +127,9 @@ Module test
         SPVIEW50.SP_SetCh(test, CD.custom15, CI.visible, 0)
 
         If config.moi > 0 Then
-            SPVIEW50.SP_SetViewOpt(0, CF.bkg_img, 0, "2") 'tipo de representacion del dibujo de fondo (imagen/color/blanco)
+            SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.bkg_img, 0, "2") 'tipo de representacion del dibujo de fondo (imagen/color/blanco)
         Else
-            SPVIEW50.SP_SetViewOpt(0, CF.bkg_img, 0, "0") 'tipo de representacion del dibujo de fondo (imagen/color/blanco)
+            SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.bkg_img, 0, "0") 'tipo de representacion del dibujo de fondo (imagen/color/blanco)
         End If
 
     End Sub
@@ -202,7 +202,7 @@ Module test
         SPVIEW50.SP_HPcalculate(0, 1)    'calculo de la potencia con el true!
         SPVIEW50.SP_SetTestInfo(0, TD.pulse_dist, config.diameter * config.RPM_TO_KMH_CT, "")
         CanalesVisibles(0)
-        SPVIEW50.SP_SetViewOpt(0, CF.bkg_img, 0, "2") 'tipo de representacion del dibujo de fondo (imagen/color/blanco)
+        SPVIEW50.SP_SetViewOpt(VIEW.MAIN, CF.bkg_img, 0, "2") 'tipo de representacion del dibujo de fondo (imagen/color/blanco)
         UpdateMaxs()
         SPVIEW50.SP_Refresh()
         SetChanged(True)
@@ -214,7 +214,7 @@ Module test
     End Sub
 
     Public Sub UpdateMaxs()
-        SPVIEW50.SP_SetChName(-1, CD.power, config.msg(5) & " (" & "W" & ")")
+        SPVIEW50.SP_SetChName(TGRD, CD.power, config.msg(5) & " (" & "W" & ")")
         If SPVIEW50.SP_GetTestCount = 0 Then
             _max_speed = 0
             _max_power = 0
@@ -491,7 +491,7 @@ Module test
                 AddTest()
                 SPVIEW50.SP_Process(0, -1) 'to resize buffer
                 CanalesVisibles(0)
-                CanalesVisibles(-1)
+                CanalesVisibles(TGRD)
             End If
             comms.CheckConnection()
             frmMain.btnStop.Visible = True
