@@ -382,11 +382,6 @@ Module SPVIEW50
     End Enum
 
     ''' <summary>
-    ''' A channel key whose timeout shows whether samples arrive.
-    ''' </summary>
-    Public Const SP_CI_RawPos10 As Short = CH.ROLLER_M
-
-    ''' <summary>
     ''' View options of SP_SetViewOpt, continuing the VO codes.
     ''' </summary>
     Public Enum CF
@@ -545,16 +540,7 @@ Module SPVIEW50
         size = TestSize
         moi = Inertia1
         PPR = Teeth
-        TPK = pulse_dist
     End Enum
-
-    ''' <summary>
-    ''' Test info items of the profile: roller diameter (mm), moment of inertia (kg m2) and pulses
-    ''' per revolution.
-    ''' </summary>
-    Public Const SP_TD_TercioL As TD = TD.Diameter1
-    Public Const SP_TD_MomentInertia As TD = TD.Inertia1
-    Public Const SP_TD_PPR As TD = TD.Teeth
 
     Public Enum SI
         TIME
@@ -949,7 +935,7 @@ Module SPVIEW50
     Public Declare Function SP_GetLossesArray Lib "SPVIEW50.dll" (ByVal test As Short, ByVal idx As Short, ByRef rpm As Single, ByRef value As Single) As Short
     Public Declare Function SP_SetLossesArray Lib "SPVIEW50.dll" (ByVal test As Short, ByVal idx As Short, ByVal rpm As Single, ByVal value As Single) As Integer
 
-    Public Declare Function SP_GetHistogram Lib "SPVIEW50.dll" (ByVal idxAs As Short) As Integer
+    Public Declare Function SP_GetHistogram Lib "SPVIEW50.dll" (ByVal idx As Short) As Integer
 
     Public Declare Function SP_AddCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal name As String, Optional ByVal color As Integer = -1) As Integer
     Public Declare Function SP_RemoveCh Lib "SPVIEW50.dll" (ByVal test As Short, ByVal key As Short) As Integer
@@ -1000,7 +986,7 @@ Module SPVIEW50
 
     Public Declare Function SP_SetChValue Lib "SPVIEW50.dll" (ByVal key As Short, ByVal newValue As Single, ByVal raw As Short) As Integer
     Public Declare Function SP_GetChValue Lib "SPVIEW50.dll" (ByVal key As Short, Optional ByRef raw As Short = 0) As Single
-    Public Declare Function SP_GetConst Lib "SPVIEW50.dll " (ByVal idx As Short) As Single
+    Public Declare Function SP_GetConst Lib "SPVIEW50.dll" (ByVal idx As Short) As Single
     Public Declare Function SP_SetConst Lib "SPVIEW50.dll" (ByVal idx As Short, ByVal newValue As Single) As Integer
 
     Public Declare Function SP_GetChPeekAddr Lib "SPVIEW50.dll" (ByVal key As Short) As Integer

@@ -177,9 +177,9 @@ Module config
         Loop
         FileClose(1)
 
-        SP_SetTestInfo(TGRD, SP_TD_TercioL, diameter, "")
-        SP_SetTestInfo(TGRD, SP_TD_MomentInertia, moi, "")
-        SP_SetTestInfo(TGRD, SP_TD_PPR, PPR, "")
+        SP_SetTestInfo(TGRD, TD.Diameter1, diameter, "")
+        SP_SetTestInfo(TGRD, TD.moi, moi, "")
+        SP_SetTestInfo(TGRD, TD.PPR, PPR, "")
 
         SP_SetRecCtrl(SP_CI_PPR, PPR)
         SP_SetRecCtrl(SP_CI_rpm_FSC, 1)
@@ -542,7 +542,7 @@ Module config
                 .lblConectando.Visible = False
             End If
 
-            chT = SP_GetChTimeout(SP_CI_RawPos10)
+            chT = SP_GetChTimeout(CH.ROLLER_M)
             ss = IIf(port = COMM_BLE_DIRECT, "bt_", "usb_")
             If con_status > 0 Then
                 ' A non-zero channel timeout is taken as data arriving, which promotes the state

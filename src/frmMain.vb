@@ -110,7 +110,7 @@ Public Class frmMain
         sp_HPcalculate(0, 1)
         Call CanalesVisibles(0)
         sp_SetMode(DEF_MODE)
-        sp_SetTestInfo(0, TD.TPK, diameter * RPM_TO_KMH_CT, "")
+        sp_SetTestInfo(0, TD.pulse_dist, diameter * RPM_TO_KMH_CT, "")
         Call picGraphs.Refresh()
         Call UpdateMaxs()
       End If

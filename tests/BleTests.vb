@@ -132,7 +132,7 @@ Module BleTests
         config._dyno_type = config.DYNO_TYPE.SPEED
         config.ReadDefaultConfigFile()
         Check(config.dyno_profile_name = "Dinamometro velocidad" And config.moi = 0 And config.PPR = 1 And config.diameter = 100, "the second profile")
-        Check(SPVIEW50.SP_GetTestInfo(-1, SPVIEW50.SP_TD_MomentInertia) = 0 And SPVIEW50.SP_GetRecCtrl(SPVIEW50.SP_CI_PPR) = 1, "handed to the library")
+        Check(SPVIEW50.SP_GetTestInfo(-1, TD.moi) = 0 And SPVIEW50.SP_GetRecCtrl(SPVIEW50.SP_CI_PPR) = 1, "handed to the library")
         config._dyno_type = config.DYNO_TYPE.POWER
         config.ReadDefaultConfigFile()
         Check(config.dyno_profile_name = "Dinamometro potencia" And config.moi = 0.025F And config.PPR = 2, "the first profile")
