@@ -405,7 +405,7 @@ Public Class frmMain
 
   Private Sub TmrUpdate_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrUpdate.Tick
 
-    Dim Nsec As Integer
+    Dim rec_status As Integer
     Dim cnt As Short = 0
 
 #Region "Update_Initial_Values"
@@ -434,8 +434,8 @@ Public Class frmMain
     Static t As Single = 0
 
 #Region "ReiniciaContador_OA_MAS_DATAS"
-    Nsec = sp_GetRecCtrl(RC.status)
-    If Nsec >= WM.START Then ClearOffTimer()
+    rec_status = sp_GetRecCtrl(RC.status)
+    If rec_status >= WM.START Then ClearOffTimer()
 #End Region
 
 #Region "Traza_cada_segundo"
@@ -446,7 +446,7 @@ Public Class frmMain
       If GetOffTimeout() Then
         ' With the off timeout active and a test past stage 2, 82 is sent each second; a send
         ' failure marks the link disconnected.
-        If Nsec > WM.GAUGES Then
+        If rec_status > WM.GAUGES Then
           If sp_PortOutput(CMD.RUN) < 0 Then 'Reactiva el motor
             con_status = COM_STAT.DISC
             Call UpdateConStatus()
@@ -463,7 +463,7 @@ Public Class frmMain
 #Region "Cancel Test due to timeout"
     ' At stage 2 or earlier, an active off timeout sends a single space; otherwise the port is
     ' closed unless port is 1002.
-    If Nsec <= WM.GAUGES Then
+    If rec_status <= WM.GAUGES Then
       If GetOffTimeout() Then
         Dim outpuString As String = " "
         'End an ongoing test by sending a blank
@@ -495,9 +495,9 @@ Public Class frmMain
 
 
 #Region "comença"
-    If Nsec = WM.START_PAUSE Then
-      ' Setting the status to RECORD pushes Nsec past START_PAUSE, so this start block runs only
-      ' once per test.
+    If rec_status = WM.START_PAUSE Then
+      ' Setting the status to RECORD pushes rec_status past START_PAUSE, so this start block
+      ' runs only once per test.
       sp_SetRecCtrl(CTRL.running, 1) 'Test is on
       sp_SetRecCtrl(RC.status, WM.RECORD)
       Call ShowMessage(msg(13), False)
@@ -505,14 +505,14 @@ Public Class frmMain
 #End Region
 
 #Region "pujant"
-    If Nsec > WM.START_PAUSE And vel >= MAX_DYNO_SPEED Then
+    If rec_status > WM.START_PAUSE And vel >= MAX_DYNO_SPEED Then
       Call ShowMessage(msg(26), False)
     End If
 #End Region
 
 #Region "acaba"
     ' The END_NOW status ends the test through the same path as the on-screen stop button.
-    If Nsec = WM.END_NOW Then
+    If rec_status = WM.END_NOW Then
       Call EndOfTest(0, False)
     End If
 

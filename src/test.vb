@@ -424,9 +424,9 @@ Module test
     Public Sub CheckStopTest()    'call this at the end of the data collection process
         Static t_out As Single = 0
         Static max_RPM As Single = 0
-        Dim max As Single
+        Dim last_rpm As Single
         Dim rpm_length As Long
-        Dim rpm_end As Single
+        Dim earlier_rpm As Single
 
         Const SAMPLES As Integer = 50 'samples to check
         Const SAMPLE_INCS As Single = 100 ' 100 RPM
@@ -438,11 +438,11 @@ Module test
         Else
             ' max_RPM follows the value 50 samples back, so it only rises with speed that has been
             ' held for a while.
-            rpm_end = SPVIEW50.SP_GetDataMatrix(0, rpm_length - SAMPLES, CD.RPM)
-            max = SPVIEW50.SP_GetDataMatrix(0, rpm_length - 1, CD.RPM)
-            If rpm_end > max_RPM Then max_RPM = rpm_end
+            earlier_rpm = SPVIEW50.SP_GetDataMatrix(0, rpm_length - SAMPLES, CD.RPM)
+            last_rpm = SPVIEW50.SP_GetDataMatrix(0, rpm_length - 1, CD.RPM)
+            If earlier_rpm > max_RPM Then max_RPM = earlier_rpm
             'si la velocidad es inferio a un umbral
-            If max < (max_RPM + SAMPLE_INCS) Then
+            If last_rpm < (max_RPM + SAMPLE_INCS) Then
                 'primera ez
                 If t_out = 0 Then t_out = DateAndTime.Timer + STOP_TIMER_VAL
 
@@ -452,9 +452,9 @@ Module test
                 End If
             Else
                 ' A new higher value cancels a pending stop and restarts the wait.
-                If max > max_RPM Then
+                If last_rpm > max_RPM Then
                     t_out = 0
-                    max_RPM = max
+                    max_RPM = last_rpm
                 End If
             End If
         End If
@@ -679,7 +679,7 @@ Module test
         If SPVIEW50.SP_GetTestCount() > 0 Then Return False
         AddTest() 'si se inserta una marca de fin de curso este es el tamaño del ensayo
         Dim tm As Long = -1
-        Dim v, pw, en As Single
+        Dim v, accel, en As Single
         en = 0
         v = 0
         On Error Resume Next
@@ -755,13 +755,13 @@ Module test
                 config.parse(txt, ";") 'skip t
                 ' Columns come in the order SaveTest writes them: t, speed, power, accel. t is
                 ' skipped and speed is turned back into RPM.
-                Dim vel As Single = config.ValC(config.parse(txt, ";")) / config.diameter / config.RPM_TO_KMH_CT
-                Dim fuerza As Single = config.ValC(config.parse(txt, ";"))
-                pw = config.ValC(config.parse(txt, ";"))
-                SPVIEW50.SP_SetDataMatrix(0, tm, CD.RPM, vel)
-                SPVIEW50.SP_SetDataMatrix(0, tm, CD.power, fuerza)
-                SPVIEW50.SP_SetDataMatrix(0, tm, CD.accel, pw)
-                If fuerza > en Then en = fuerza
+                Dim rpm As Single = config.ValC(config.parse(txt, ";")) / config.diameter / config.RPM_TO_KMH_CT
+                Dim power As Single = config.ValC(config.parse(txt, ";"))
+                accel = config.ValC(config.parse(txt, ";"))
+                SPVIEW50.SP_SetDataMatrix(0, tm, CD.RPM, rpm)
+                SPVIEW50.SP_SetDataMatrix(0, tm, CD.power, power)
+                SPVIEW50.SP_SetDataMatrix(0, tm, CD.accel, accel)
+                If power > en Then en = power
                 tm += 1
             End If
         End While
@@ -1056,24 +1056,24 @@ Module test
     Public Function RepairTest(ByVal test As Integer) As Integer
         Dim Length As Long = SPVIEW50.SP_GetTestSize(test)
         Dim lastval, val As Single
-        Dim total_time As Long
-        Dim val_inhbt, last_inhbt As Short
+        Dim missing As Long
+        Dim last_counter, counter As Short
         Dim t As Short
-        val_inhbt = 0
-        last_inhbt = 0
+        last_counter = 0
+        counter = 0
         val = 0
         lastval = 0
         Dim k As Short = 0
         While k < Length
             val = SPVIEW50.SP_GetDataMatrix(test, k, CD.RPM)
-            last_inhbt = SPVIEW50.SP_GetDataMatrix(test, k, CD.custom15)
+            counter = SPVIEW50.SP_GetDataMatrix(test, k, CD.custom15)
             If k > 1 Then
-                t = last_inhbt - val_inhbt
+                t = counter - last_counter
                 ' Wrap of the 8-bit counter: previous 254 and current 2 give t = -252 + 256 = 4,
                 ' so 3 frames are missing.
                 If t < 0 Then t += 256
                 If t > 1 Then
-                    total_time += t - 1
+                    missing += t - 1
                     ' Missing RPM values are spread linearly between the last good sample and this
                     ' one; a step from 900 to 1000 over t = 4 gives increments of 25. This sample
                     ' and the ones after it move t - 1 places on to make room for them.
@@ -1096,10 +1096,10 @@ Module test
                 End If
             End If
             lastval = val
-            val_inhbt = last_inhbt
+            last_counter = counter
             k += 1
         End While
-        If total_time = 0 Then Exit Function
+        If missing = 0 Then Exit Function
         Dim rpm_value As Single = 0.4 'sensor_pulse   'valor de incremento propuesto detectado
         Dim sincro, sinc_diff As Long
 
@@ -1120,14 +1120,14 @@ Module test
                     k += 1
                     sinc_diff = SPVIEW50.SP_GetDataMatrix(test, k + 30, CD.custom15)
                     If sinc_diff = 0 Then
-                        last_inhbt = SPVIEW50.SP_GetDataMatrix(test, k + 30 - 1, CD.custom15)
-                        SPVIEW50.SP_SetDataMatrix(test, k + 30, CD.custom15, last_inhbt + 1)
+                        counter = SPVIEW50.SP_GetDataMatrix(test, k + 30 - 1, CD.custom15)
+                        SPVIEW50.SP_SetDataMatrix(test, k + 30, CD.custom15, counter + 1)
                         sincro = k + 30 * 2
                     End If
                 End While
             End If
         Next
-        Return total_time
+        Return missing
     End Function
 
     ''' <summary>
