@@ -76,9 +76,7 @@ Module comms
             Static prox_pregunta As Single
             If DateAndTime.Timer > prox_pregunta Then
                 prox_pregunta = DateAndTime.Timer + 1
-                Dim comando As String
-                comando = "N"
-                SP_PortOutput(comando, 1)
+                SP_PortOutput("N", 1)
             End If
         End If
         Dim buff As String
@@ -139,17 +137,16 @@ Module comms
     Public Sub myConnect()
         ' Port 0 falls back to Bluetooth.
         If port = 0 Then port = COMM_BLE_DIRECT
-        Dim c As frmMain = frmMain
         UpdateConStatus()
         If port <= COMM_BLE_DIRECT Then
-            c.lblConectando.Visible = True
-            c.lblConectando.Refresh()
+            frmMain.lblConectando.Visible = True
+            frmMain.lblConectando.Refresh()
             UpdatefrmBLE()            'update_ble_form
         End If
         con_status = COM_STAT.DISC       'p/action
 
         SP_SetRemoteHost(MAC, 0)
-        c.Cursor = Cursors.WaitCursor
+        frmMain.Cursor = Cursors.WaitCursor
         con_status = SP_PortOpen(port)   'conect
         ' On these ports the link goes through AT commands, with a 100 ms pause before connecting
         ' to MAC.
@@ -158,10 +155,9 @@ Module comms
             Sleep(100)
             SP_PortOutput("AT+CON" & MAC)
         End If
-        c.Cursor = Cursors.Default
+        frmMain.Cursor = Cursors.Default
 
         UpdateConStatus()
-        c = Nothing
 
         ClearOffTimer()
     End Sub

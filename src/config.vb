@@ -154,7 +154,6 @@ Module config
         Dim fn As String = appdir & "\default_config.ini"
 
         Dim i = 0
-        Dim nreg As Integer
         Dim s As String
         FileOpen(1, fn, OpenMode.Input, OpenAccess.Read, OpenShare.Default)
         Do Until EOF(1)
@@ -458,7 +457,6 @@ Module config
 
     Public Function myFormat(ByVal numero As Object, ByVal decimales As Integer) As String
         Dim ss As String
-        Dim out As String
 
         ss = "0"
         If decimales > 0 Then ss = "0."
@@ -468,8 +466,7 @@ Module config
         Loop
         ' Format follows the current culture, so a comma decimal is turned into "."; the pattern
         ' has no grouping. For example, 3.14159 with 2 decimals uses "0.00" and gives "3.14".
-        out = Replace(Format(numero, ss), ",", ".")
-        myFormat = out
+        myFormat = Replace(Format(numero, ss), ",", ".")
     End Function
 
     Public Sub UpdateGaugesNames()
@@ -596,7 +593,7 @@ Module config
         Dim level_lipo() As Single = {0, 15, 50, 75, 100}
         Dim volt_nimh() As Single = {3.0, 3.6, 3.9, 4.3}
         Dim level_nimh() As Single = {0, 20, 50, 75, 100}
-        Dim ss, y1, y0, x1, x0, lev As Single
+        Dim ss, y1, x1 As Single
         Dim out As Integer = 100
         Dim refer_volt(), refer_level() As Single
         Dim i As Int16
@@ -756,7 +753,6 @@ Module config
     End Sub
 
     Public Sub Datalog_do()
-        Dim default_dir As String
         Try
             With frmMain
                 ' Fields must stay in the order of the header written in OpenLog. Write errors are

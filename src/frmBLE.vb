@@ -192,7 +192,7 @@ Public Class frmBLE
         SP_SetRemoteHost(config.MAC, 0)
 
         'Wha es un pas pel port
-        config.con_status = CType(SP_PortOpen(CType(config.port, Short)), config.COM_STAT)
+        config.con_status = SP_PortOpen(config.port)
         SaveSetting(config.app_name, "main", "SN", config._ultimo_sn)
         SaveSetting(config.app_name, "main", "MAC", config.MAC)
         myConnect()

@@ -465,10 +465,9 @@ Public Class frmMain
     ' closed unless port is 1002.
     If rec_status <= WM.GAUGES Then
       If GetOffTimeout() Then
-        Dim outpuString As String = " "
         'End an ongoing test by sending a blank
         'space so that the dyno shuts off
-        If sp_PortOutput(outpuString) < 0 Then 'Reactiva el motor
+        If sp_PortOutput(" ") < 0 Then 'Reactiva el motor
           con_status = COM_STAT.DISC
           Call UpdateConStatus()
         End If

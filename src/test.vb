@@ -366,12 +366,11 @@ Module test
     End Sub
 
     Public Sub CheckDefaults()
-        Dim frm As frmMain = frmMain
         If _dyno_serial_number = "" Then _dyno_serial_number = config._ultimo_sn
-        If frm.txtNumSerieDyno.Text = "" Then frm.txtNumSerieDyno.Text = _dyno_serial_number
+        If frmMain.txtNumSerieDyno.Text = "" Then frmMain.txtNumSerieDyno.Text = _dyno_serial_number
 
-        If config._certificado_rodillo <> "" Then frm.txtCertRodillo.Text = config._certificado_rodillo
-        If config._certificado_electronica <> "" Then frm.txtCertElectronica.Text = config._certificado_electronica
+        If config._certificado_rodillo <> "" Then frmMain.txtCertRodillo.Text = config._certificado_rodillo
+        If config._certificado_electronica <> "" Then frmMain.txtCertElectronica.Text = config._certificado_electronica
 
     End Sub
 
@@ -390,8 +389,7 @@ Module test
     ''' Six digits with leading zeros: 12 gives "000012".
     ''' </summary>
     Private Function GetNumInforme() As String
-        Dim txt As String = Format(config.num_informe, "000000")
-        Return txt
+        Return Format(config.num_informe, "000000")
     End Function
 
     Public Sub IncNumInforme()
@@ -679,9 +677,7 @@ Module test
         If SPVIEW50.SP_GetTestCount() > 0 Then Return False
         AddTest() 'si se inserta una marca de fin de curso este es el tamaño del ensayo
         Dim tm As Long = -1
-        Dim v, accel, en As Single
-        en = 0
-        v = 0
+        Dim accel As Single
         On Error Resume Next
         ' If the file cannot be opened the error is shown and the function returns False;
         ' NuevoEnsayo and AddTest have already cleared the display by then.
@@ -761,7 +757,6 @@ Module test
                 SPVIEW50.SP_SetDataMatrix(0, tm, CD.RPM, rpm)
                 SPVIEW50.SP_SetDataMatrix(0, tm, CD.power, power)
                 SPVIEW50.SP_SetDataMatrix(0, tm, CD.accel, accel)
-                If power > en Then en = power
                 tm += 1
             End If
         End While
