@@ -82,8 +82,8 @@ Public Class frmBLE
         '  inicializar las COM
         Dim entrada As String = New String(" ", 500)
         Dim sp As String
-        Dim com As String
-        Dim st As String
+        Dim mac As String
+        Dim dyno_name As String
         SP_EnumIPs(IP_INF.BLE, entrada)
 
         ' refresh connections
@@ -93,12 +93,12 @@ Public Class frmBLE
         Do While (Not Mid(entrada, 1, 1) = " ") And (Not entrada = "")
             sp = parse(entrada, "|")
             If (Mid(sp, 1, 1) = " ") Or (sp = "") Then Exit Do
-            st = parse(sp, "...")
-            com = parse(sp, "-")
-            com = UCase(sp)
+            dyno_name = parse(sp, "...")
+            parse(sp, "-")
+            mac = UCase(sp)
             ' Each item is "name<TAB>address". lstBLE_Click splits it at the tab into serial
             ' number and MAC, so both places must keep this layout.
-            If UCase(Mid(st, 1, 3)) = "SP0" Then lstBLE.Items.Add(st & vbTab & com)
+            If UCase(Mid(dyno_name, 1, 3)) = "SP0" Then lstBLE.Items.Add(dyno_name & vbTab & mac)
 
         Loop
 

@@ -724,7 +724,7 @@ Public Class frmMain
 
 #Region "Connexio"
 
-  Private Sub picBT_on_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles picConnection.Click
+  Private Sub picConnection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles picConnection.Click
     Call conectar()
   End Sub
 

@@ -26,7 +26,7 @@ Module DynoTests
         Press(f, Keys.F3)
         WaitFor(Function() config.con_status = config.COM_STAT.DATA, 5, "F3 reconnects")
         Press(f, Keys.F4)
-        Raise(f, "picBT_on_Click")
+        Raise(f, "picConnection_Click")
         WaitFor(Function() config.con_status = config.COM_STAT.DATA, 5, "the icon reconnects")
     End Sub
 
