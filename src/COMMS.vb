@@ -130,7 +130,7 @@ Module comms
         If SP_PortGetStatus() = 0 Then con_status = COM_STAT.DISC
         ' Only Bluetooth and ports below 256 reconnect automatically, so simulation (1000) and
         ' FTDI (1002) do not.
-        If con_status <= 0 And (port = COMM_BLE_DIRECT Or port < 256) Then
+        If con_status <= COM_STAT.DISC And (port = COMM_BLE_DIRECT Or port < 256) Then
             myConnect()
         End If
     End Sub

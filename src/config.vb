@@ -534,14 +534,14 @@ Module config
         With frmMain
             If con_status = COM_STAT.NORETRY Then
                 .lblConectando.Visible = False
-            ElseIf SP_PortGetStatus() > 1 And con_status < 1 Then
+            ElseIf SP_PortGetStatus() > 1 And con_status < COM_STAT.CONN Then
                 con_status = COM_STAT.CONN
                 .lblConectando.Visible = False
             End If
 
             chT = SP_GetChTimeout(CH.ROLLER_M)
             ss = IIf(port = COMM_BLE_DIRECT, "bt_", "usb_")
-            If con_status > 0 Then
+            If con_status > COM_STAT.DISC Then
                 ' A non-zero channel timeout is taken as data arriving, which promotes the state
                 ' to DATA and picks the "blue" icon.
                 If (chT <> 0) Then
@@ -559,7 +559,7 @@ Module config
             .picConnection.Visible = True
 
             ' With no link or no data, the shown battery reading would be stale, so it is blanked.
-            If (con_status <= 0) Or (chT = 0) Then
+            If (con_status <= COM_STAT.DISC) Or (chT = 0) Then
                 .lblBat.Text = "-"
             End If
 
@@ -627,7 +627,7 @@ Module config
             If numcounts < 10 Then
                 numcounts += 1
             Else
-                If con_status >= 1 Then
+                If con_status >= COM_STAT.CONN Then
                     test.ShowMessage(43, True)
                     comms.myClose()
                     UpdateConStatus()

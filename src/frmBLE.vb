@@ -197,7 +197,7 @@ Public Class frmBLE
         SaveSetting(config.app_name, "main", "MAC", config.MAC)
         myConnect()
         ' si es BLE y el status es mayor o igual a 0 (que sera 1) ponerlo a 1 siempre
-        If config.port = COMM_BLE_DIRECT AndAlso config.con_status >= 0 Then config.con_status = config.COM_STAT.CONN
+        If config.port = COMM_BLE_DIRECT AndAlso config.con_status >= config.COM_STAT.DISC Then config.con_status = config.COM_STAT.CONN
         ' For internal Bluetooth (1003), any non-negative result from SP_PortOpen has just been
         ' forced to CONN before the status is shown.
         config.UpdateConStatus()
