@@ -90,7 +90,7 @@ Module test
         pic.Visible = True
         pic.Left = 0
         DD_Set_Prop(0, DialProp.DP_RANGE, config.MAX_SPEED_GRD)
-        DD_Set_Prop(0, DialProp.DP_STYLE, 1)
+        DD_Set_Prop(0, DialProp.DP_STYLE, GaugeStyle.GS_WHITE)
         DD_Set_Prop(0, DialProp.DP_BORDER, 1)
         pic = Nothing
         pic = frmMain.picPot
@@ -99,7 +99,7 @@ Module test
             pic.Visible = True
             pic.Left = 0
             DD_Set_Prop(1, DialProp.DP_RANGE, config.MAX_POT_GRD)
-            DD_Set_Prop(1, DialProp.DP_STYLE, 1)
+            DD_Set_Prop(1, DialProp.DP_STYLE, GaugeStyle.GS_WHITE)
             DD_Set_Prop(1, DialProp.DP_BORDER, 1)
         Else
             pic.Visible = False
